@@ -41,6 +41,29 @@ Namespace RenleTro.RFID.ThingMagic
             Return (MinTxPower_dBm_M5eC <= RFPower_dBm) = True And (RFPower_dBm <= MaxTxPower_dBm_M6e_Nano) = True
         End Function
 
+        ''' <summary>
+        ''' Hex text to bytes, two digits a byte. Anything that is not a hex digit, such as the ':'
+        ''' or '-' between pairs, is skipped; an odd digit count takes a leading 0.
+        ''' </summary>
+        Public Function HexStringToByteArray(ByVal Hex As String) As Byte()
+            Dim Digits As String = New String(Hex.Where(AddressOf Uri.IsHexDigit).ToArray())
+            If Digits.Length Mod 2 = 1 Then Digits = "0" & Digits
+            Dim Bytes(Digits.Length \ 2 - 1) As Byte
+            For i As Integer = 0 To Bytes.Length - 1
+                Bytes(i) = Convert.ToByte(Digits.Substring(i * 2, 2), 16)
+            Next
+            Return Bytes
+        End Function
+
+        ''' <summary>
+        ''' Hex text to big-endian words, four digits a word, separators skipped as above.
+        ''' </summary>
+        Public Function HexStringToUInt16Array(ByVal Hex As String) As UInt16()
+            Dim Bytes() As Byte = HexStringToByteArray(Hex)
+            If Bytes.Length Mod 2 = 1 Then Bytes = New Byte() {0}.Concat(1, Bytes, Bytes.Length)
+            Return New ByteReader(Bytes).ReadUInt16Array(Bytes.Length \ 2)
+        End Function
+
     End Module
 
     Public Class ReaderInformation
@@ -118,7 +141,7 @@ Namespace RenleTro.RFID.ThingMagic
             ' Masking with 31 drops the invert and extended-data bits, so the case matches on the
             ' contents type alone.
             Select Case CUInt(SelectOptions) And 31
-                Case SEL_CONTENTS_EPC, SEL_CONTENTS_TAG, SEL_CONTENTS_USER, SEL_CONTENTS_RESERVE
+                Case SEL_CONTENTS_EPC, SEL_CONTENTS_TAG, SEL_CONTENTS_USER, SEL_CONTENTS_RESERVE, SelectContents.ByTIDMemoryBank, SelectContents.ByEPCMemoryBank
                     If SelectOptions = SEL_CONTENTS_EPC Then
                     Else
                         ' Every type except EPC writes the 4-byte address first.
@@ -513,7 +536,7 @@ Namespace RenleTro.RFID.ThingMagic
 
         End Function
 
-        Public Function RxResponse(Optional ByVal Timeout As Integer = Threading.Timeout.Infinite) As MercuryFrame
+        Public Function RxResponse(Optional ByVal Timeout As Integer = System.Threading.Timeout.Infinite) As MercuryFrame
             Dim Result As MercuryFrame = Nothing
             ' Frames come back in arrival order and are not matched to the last command sent, so a
             ' caller should check the command code. The default timeout waits forever; a timeout

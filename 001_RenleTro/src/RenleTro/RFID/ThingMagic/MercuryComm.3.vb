@@ -388,10 +388,10 @@ Partial Public Class MercuryComm
 
 #Region "5.4.5 Read Multiple Tags [ReadTagMultiple_ms]"
     ''' <summary>
-    ''' This overload searches with AntennaSelection.Multiple.
+    ''' This overload searches with AntennaSelection.CONFIGURED_ANTENNA.
     ''' </summary>
     Public Function ReadTagMultiple(ByVal Timeout_ms As UInt16, ByRef NumTagsRead As Byte) As Boolean
-        Return ReadTagMultiple(AntennaSelection.Multiple, Timeout_ms, NumTagsRead)
+        Return ReadTagMultiple(AntennaSelection.CONFIGURED_ANTENNA, Timeout_ms, NumTagsRead)
     End Function
 
     ''' <summary>
@@ -444,7 +444,7 @@ Partial Public Class MercuryComm
         'Sub Opcode when reading metadata
         bw.Write(CByte(&HF0))
         'Search Flags with Read Data
-        bw.Write(CUShort(SearchFlags Or AntennaSelection.ReadData))
+        bw.Write(CUShort(SearchFlags Or AntennaSelection.READ_MULTIPLE_SEARCH_FLAGS_EMBEDDED_OP))
         bw.Write(Timeout_ms)
         bw.Write(CByte(&H0))
         bw.Write(CByte(&H0))
@@ -490,7 +490,7 @@ Partial Public Class MercuryComm
         Dim RxRsp As MercuryRspFrame = Nothing
         Dim bw As New Utility.ByteWriter(True)
         bw.Write(CByte(TagFilter.SelectOptions))
-        bw.Write(CUShort(AntennaSelection.Multiple))
+        bw.Write(CUShort(AntennaSelection.CONFIGURED_ANTENNA))
 
         bw.Write(Timeout_ms)
         bw.Write(AccessPassword)
@@ -643,7 +643,7 @@ Partial Public Class MercuryComm
                     Dim ReadIndex As UInt16 = Rd.ReadUInt16()
                     Rd.ReadByte()
                     Dim tMetaDataFlags = Rd.ReadByte()
-                    If (tMetaDataFlags > 1) Then
+                    If (tMetaDataFlags >= 1) Then
                         ' The loop stops at the end of the data or at the cap, whichever comes
                         ' first.
                         While (Not Rd.EndOfData)
@@ -665,7 +665,8 @@ Partial Public Class MercuryComm
                                 tag.SetLogicalAntenna(Rd.ReadByte())
                             End If
                             If CUShort(Flags) And MetaDataFlags.FrequencyID Then
-                                'Frequency ??(not implimented)
+                                ' The three frequency bytes are skipped, as in ReadTagSingle.
+                                Rd.ReadBytes(3)
                             End If
                             If CUShort(Flags) And MetaDataFlags.TimeStamp Then
                                 tag.TimeStamp = Rd.ReadUInt32()
@@ -680,6 +681,9 @@ Partial Public Class MercuryComm
                                 tag.TagDataLength = Rd.ReadUInt16()
                                 Dim tWordCount As Integer = tag.TagDataLength \ 2 ' * words ...
                                 tag.TagData = Rd.ReadUInt16Array(tWordCount)
+                            End If
+                            If CUShort(Flags) And MetaDataFlags.GPIOStatus Then
+                                tag.GPIO = Rd.ReadByte()
                             End If
 
                             ' number of bytes in the tag's EPC data ...
