@@ -42,11 +42,9 @@ Namespace RenleTro.Communications
             Try
                 While IsConnected
                     Dim Count As Integer = Source.Read(Buffer, 0, Buffer.Length)
-                    If Count > 0 Then
-                        RaiseDataRx(Buffer.GetSubset(0, Count), Count)
-                    ElseIf Count < 0 OrElse Not Source.CanRead Then
-                        Exit While
-                    End If
+                    ' A read gives 0 only once the stream has ended.
+                    If Count <= 0 Then Exit While
+                    RaiseDataRx(Buffer.GetSubset(0, Count), Count)
                 End While
             Catch ex As Exception
                 Logger.AppLogger.LogMsg(Logger.LogLevel.Debug, "{0} read ended: {1}", Me.GetType().Name, ex.Message)

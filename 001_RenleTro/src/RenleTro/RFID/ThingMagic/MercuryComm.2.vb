@@ -67,7 +67,7 @@ Partial Public Class MercuryComm
     Public ReadOnly Property ApplicationFWDate() As String
         Get
             If mReaderInformation Is Nothing Then Return ""
-            Return mReaderInformation.ApplicationFWDate.ToString("X")
+            Return mReaderInformation.ApplicationFWDate.ToString("yyyyMMdd")
         End Get
     End Property
     Public ReadOnly Property ApplicationFWVersion() As String
