@@ -247,7 +247,7 @@ Public Class Form1
 		Dim buf() As UInt16 = reader.ReadUInt16Array(6)
 
 		If Not ReaderSingleton Is Nothing Then
-			If ReaderSingleton.C1G2WriteMemoryBank(2, C1G2.MemoryBank.EPC, 0, buf) Then
+			If ReaderSingleton.C1G2WriteMemoryBank(2, C1G2.MemoryBank.EPCMemory, 0, buf) Then
 				Me.TagIdTextBox.BackColor = Drawing.Color.Green
 				Me.TagIdTextBox.ForeColor = Drawing.Color.White
 			Else
@@ -263,7 +263,7 @@ Public Class Form1
 
 		Dim nTags As Byte = 0
 		Me.TagCountLabel.Text = "?"
-		If ReaderSingleton.ReadTagMultipleWithData(AntennaSelection.Immediate, C1G2.MemoryBank.TID, 0, 4, 500, nTags) Then
+		If ReaderSingleton.ReadTagMultipleWithData(AntennaSelection.CONFIGURED_ANTENNA, C1G2.MemoryBank.TIDMemory, 0, 4, 500, nTags) Then
 			Me.TagCountLabel.Text = nTags.ToString
 		End If
 
@@ -290,19 +290,21 @@ Public Class Form1
 
 		Dim EPC As String = Me.TagListView.SelectedItems(0).Name
 		Dim idBytes() As Byte = Misc.HexStringToByteArray(EPC)
-		' The filter matches 96 EPC bits from bit 0, so only the selected tag is addressed.
-		Dim filter As New SelectFilter(SelectContents.EPC, False, False, 0, 96, idBytes)
+		' The filter matches 96 EPC bits from bit 20h, where the EPC starts, so only the selected
+		' tag is addressed.
+		Dim filter As New SelectFilter(SelectContents.ByEPCMemoryBank, False, False, &H20, 96, idBytes)
 
-		Dim pc() As UInt16 = Misc.HexStringToUInt16Array("3000")
-		' The kill is attempted only if this reserved-bank write succeeds.
-		If ReaderSingleton.C1G2WriteMemoryBank(0, C1G2.MemoryBank.Reserved, 0, filter, pc, 500) Then
+		' KillPass goes into the kill password words first; the kill is attempted only if this
+		' reserved-bank write succeeds.
+		Dim killPassword() As UInt16 = {CUShort(KillPass >> 16), CUShort(KillPass And &HFFFFUI)}
+		If ReaderSingleton.C1G2WriteMemoryBank(0, C1G2.MemoryBank.Reserved, 0, filter, killPassword, 500) Then
 			If ReaderSingleton.C1G2KillTag(KillPass, filter) Then
 				AppLogger.LogMsg(LogLevel.Debug, "Tag Killed")
 			Else
 				AppLogger.LogMsg(LogLevel.Debug, "Kill Failed with code {0}\tMessage {1}", ReaderSingleton.LastStatusCode, ReaderSingleton.LastStatusMessage)
 			End If
 		Else
-			AppLogger.LogMsg(LogLevel.Debug, "PC Programming Failed with code {0}\tMessage {1}", ReaderSingleton.LastStatusCode, ReaderSingleton.LastStatusMessage)
+			AppLogger.LogMsg(LogLevel.Debug, "Kill Password Programming Failed with code {0}\tMessage {1}", ReaderSingleton.LastStatusCode, ReaderSingleton.LastStatusMessage)
 		End If
 
 	End Sub

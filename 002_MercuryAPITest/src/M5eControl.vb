@@ -605,7 +605,7 @@ Public Class M5eControl
                 System.Threading.Thread.Sleep(200)
                 mMercuryComm.StartBootloader()
                 RaiseEvent FlashingFWStatus(0, "Erasing old Firmware...")
-                mMercuryComm.EraseFlashSector(&H8959121UI, FlashMemorySector.Application)
+                mMercuryComm.EraseFlashSector(&H8959121UI, FlashMemorySector.AppFirmware)
                 Dim Address As UInteger = 0
                 Dim ImageBuffer(239) As Byte
                 ' Taken after the header is read, so progress counts image bytes only.
@@ -618,7 +618,7 @@ Public Class M5eControl
                     ImageBuffer = FWStrmReader.ReadBytes(240)
                     ' An empty chunk ends the flash with no completion event and no reconnect.
                     If ImageBuffer.Length = 0 Then Return 'An exception occured
-                    mMercuryComm.WriteFlashSector(&H2254410UI, Address, FlashMemorySector.Application, ImageBuffer)
+                    mMercuryComm.WriteFlashSector(&H2254410UI, Address, FlashMemorySector.AppFirmware, ImageBuffer)
                     Address += ImageBuffer.Length
                     ' Percent is bytes consumed divided by the image size. For example, after two
                     ' chunks of a 1000-byte image that is 480 / 1000 * 100 = 48.
@@ -628,7 +628,7 @@ Public Class M5eControl
                 ' Initialize also reapplies region and configuration to the new firmware.
                 Disconnect() 'Reconnect will set us back to the Application
                 Initialize()
-            Case CtrlEventId.ReadTagStart
+            Case CtrlEventId.ReadTagStart, CtrlEventId.ReadTagWithTID
                 UpdateTxPower()
                 mPollReaderEvent.Set()
                 mIsIdle = False
@@ -873,7 +873,7 @@ Public Class M5eControl
 
             For Each Baud In BaudRateList
                 ' A new FTDI connection is made for every baud rate tried.
-                Dim FTDIConn As New FTDIUSBConnection(SerialNumber, Baud, FTDI.Data_Bits.EIGHTBITS, FTDI.Parity.NONE, FTDI.Stop_Bits.ONE)
+                Dim FTDIConn As New FTDIUSBConnection(SerialNumber, Baud, FTDI.Data_Bits.BITS_8, FTDI.Parity.NONE, FTDI.Stop_Bits.STOP_BITS_1)
                 mMercuryComm.Connect(FTDIConn)
 
                 If (mMercuryComm.IsConnected = True) Then
@@ -966,7 +966,7 @@ Public Class M5eControl
             If (Succeeded) Then
             Else
 
-                If (mMercuryComm.LastStatusCode <> MercuryComm.StatusCode.Success) Then
+                If (mMercuryComm.LastStatusCode <> MercuryComm.StatusCode.Successful) Then
                     RaiseEvent StatusChange(Me, CtrlState.Faulted)
                 End If
             End If
@@ -993,7 +993,7 @@ Public Class M5eControl
         Dim BytesRead As Integer = 0
         Dim Succeeded As Boolean = False
 
-        Static AntennaIndex As AntennaSelection = AntennaSelection.All
+        Static AntennaIndex As AntennaSelection = AntennaSelection.CONFIGURED_LIST
 
         Dim tempCount As Integer = 0
 
@@ -1022,7 +1022,7 @@ Public Class M5eControl
             If (Succeeded) Then
             Else
 
-                If (mMercuryComm.LastStatusCode <> MercuryComm.StatusCode.Success) Then
+                If (mMercuryComm.LastStatusCode <> MercuryComm.StatusCode.Successful) Then
                     RaiseEvent StatusChange(Me, CtrlState.Faulted)
                 End If
             End If
@@ -1281,7 +1281,7 @@ Public Class M5eControl
         Try
             Succeeded = mMercuryComm.ClearTagBuffer()
 
-            Succeeded = mMercuryComm.ReadTagMultipleWithData(ThingMagic.AntennaSelection.All,
+            Succeeded = mMercuryComm.ReadTagMultipleWithData(ThingMagic.AntennaSelection.CONFIGURED_LIST,
                                                             C1G2.MemoryBank.TIDMemory, MemAdr, DataLen, ThreadSleep, TagDataFound)
             BytesRead += TagDataFound
 
@@ -1310,7 +1310,7 @@ Public Class M5eControl
             If (Succeeded) Then
             Else
 
-                If (mMercuryComm.LastStatusCode <> MercuryComm.StatusCode.Success) Then
+                If (mMercuryComm.LastStatusCode <> MercuryComm.StatusCode.Successful) Then
                     RaiseEvent StatusChange(Me, CtrlState.Faulted)
                 End If
             End If

@@ -36,9 +36,9 @@ Public Class frmFlashFirmware
     Private Function InitWithExistingM6e() As String
         Dim iNumAttachedDevices As UInt32 = 0
         Dim strSerialNumber As String = Nothing
-        Dim iStat As FTDI.StatusCode = FTDI.StatusCode.Okay
+        Dim iStat As FTDI.StatusCode = FTDI.StatusCode.OK
 
-        iStat = FTDI.StatusCode.Okay
+        iStat = FTDI.StatusCode.OK
         iNumAttachedDevices = 0
         If FTDIUSBPort.GetNumberAttachedDevices(iNumAttachedDevices, iStat) Then
             Console.WriteLine(My.Resources.NumberOfFTDIDevicesFound + iNumAttachedDevices.ToString())
@@ -58,7 +58,7 @@ Public Class frmFlashFirmware
 
         Dim FTDIDevices As List(Of FTDI.DeviceInfo) = Nothing
 
-        iStat = FTDI.StatusCode.Okay
+        iStat = FTDI.StatusCode.OK
         If FTDIUSBPort.GetDeviceList(FTDIDevices, iStat) Then
             If FTDIDevices.Count > 0 Then
                 For Each device As FTDI.DeviceInfo In FTDIDevices
@@ -116,7 +116,7 @@ Public Class frmFlashFirmware
         Dim foundDev As Boolean = False
         FTDIDevices = Nothing
 
-        Dim iStat As FTDI.StatusCode = FTDI.StatusCode.Okay
+        Dim iStat As FTDI.StatusCode = FTDI.StatusCode.OK
         If FTDIUSBPort.GetDeviceList(FTDIDevices, iStat) Then
             For Each device As FTDI.DeviceInfo In FTDIDevices
                 If device.ID = GEMINI_UHF_PID OrElse device.ID = M6e_DevKit_PID Then
@@ -153,7 +153,7 @@ Public Class frmFlashFirmware
 
             ' The FTDI chip ID has already been obtained, specify it when starting up
             mRdrMgr.SerialNumber = serial
-            mRdrMgr.Antenna = M5eNET.Antennas.First
+            mRdrMgr.Antenna = M5eNET.Antennas.Antenna1
 
             mRdrMgr.Start()
         End If

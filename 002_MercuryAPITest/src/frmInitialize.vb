@@ -162,10 +162,10 @@ Partial Public Class frmInitialize
             If PrcCheckBox.Checked Then
                 mRdrMgr.OperatingRegion = RegionCodes.CHINA
             Else
-                mRdrMgr.OperatingRegion = RegionCodes.NA
+                mRdrMgr.OperatingRegion = RegionCodes.NORTHAMERICA
             End If
 
-            mRdrMgr.Antenna = Antennas.Ant_1
+            mRdrMgr.Antenna = Antennas.Antenna1
 
             mRdrMgr.Start()
         End If

@@ -143,7 +143,7 @@ Public Class frmMassTagClear
                     mRdrMgr.SerialNumber = PortComboBox.Text
                 End If
 
-                mRdrMgr.Antenna = Antennas.Ant1
+                mRdrMgr.Antenna = Antennas.Antenna1
 
                 mRdrMgr.Start()
             End If
@@ -177,7 +177,7 @@ Public Class frmMassTagClear
                 ReaderStatusLabel.Text = "Disconnected"
             End If
         Catch ex As Exception
-            AppLogger.LogMsg(LogLevel.ERR, "Unable to setup connected state - {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.Error, "Unable to setup connected state - {0}", ex.Message)
         End Try
 
     End Sub
@@ -262,7 +262,7 @@ Public Class frmMassTagClear
             TxPowerUpDown.Maximum = sender.MaxTxPower_dBm
 
         Catch ex As Exception
-            AppLogger.LogMsg(LogLevel.ERR, "Unable to setup Reader Information from mRdrMgr_ReaderInformationChange - {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.Error, "Unable to setup Reader Information from mRdrMgr_ReaderInformationChange - {0}", ex.Message)
         End Try
     End Sub
 
@@ -300,7 +300,7 @@ Public Class frmMassTagClear
             End Select
 
         Catch ex As Exception
-            AppLogger.LogMsg(LogLevel.ERR, "Unable to set connected status - {0}", ex.Message)
+            AppLogger.LogMsg(LogLevel.Error, "Unable to set connected status - {0}", ex.Message)
         End Try
     End Sub
 

@@ -16,7 +16,7 @@ Namespace My
         
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()>  _
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = Global.MercuryAPITest.frmFlashFirmware
+            Me.MainForm = Global.MercuryAPITest.frmMain
         End Sub
     End Class
 End Namespace
