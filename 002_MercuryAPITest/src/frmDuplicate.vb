@@ -79,46 +79,61 @@ Public Class frmDuplicate
     End Sub
 
     Private Sub mRdrMgr_ConnectionStatusChanged(connected As Boolean) Handles mRdrMgr.ConnectionStatusChanged
-        ' Reader events come on the control's thread; each handler re-posts itself to the UI thread.
-        If InvokeRequired Then BeginInvoke(New M5eControl.ConnectionStatusChangedDelegate(AddressOf mRdrMgr_ConnectionStatusChanged), connected) : Return
-        ReaderStateLabel.Text = If(connected, "Connected", "Not connected")
-        If connected Then ConnectButton.Text = "Disconnect"
-        SetUIMode(connected)
+        Try
+            ' Reader events come on the control's thread; each handler re-posts itself to the UI thread.
+            If InvokeRequired Then BeginInvoke(New M5eControl.ConnectionStatusChangedDelegate(AddressOf mRdrMgr_ConnectionStatusChanged), connected) : Return
+            ReaderStateLabel.Text = If(connected, "Connected", "Not connected")
+            If connected Then ConnectButton.Text = "Disconnect"
+            SetUIMode(connected)
+        Catch ex As Exception
+            AppLogger.LogMsg(LogLevel.EXCEPT, "Exception for {0}", ex.Message)
+        End Try
     End Sub
 
     Private Sub mRdrMgr_StatusChange(sender As M5eControl, state As M5eControl.CtrlState) Handles mRdrMgr.StatusChange
-        If InvokeRequired Then BeginInvoke(New M5eControl.StatusChangeDelegate(AddressOf mRdrMgr_StatusChange), sender, state) : Return
-        ReaderStateLabel.Text = state.ToString()
-        If state = M5eControl.CtrlState.Stopped Then
-            ConnectButton.Text = "Connect"
-            SetUIMode(False)
-        End If
+        Try
+            If InvokeRequired Then BeginInvoke(New M5eControl.StatusChangeDelegate(AddressOf mRdrMgr_StatusChange), sender, state) : Return
+            ReaderStateLabel.Text = state.ToString()
+            If state = M5eControl.CtrlState.Stopped Then
+                ConnectButton.Text = "Connect"
+                SetUIMode(False)
+            End If
+        Catch ex As Exception
+            AppLogger.LogMsg(LogLevel.EXCEPT, "Exception for {0}", ex.Message)
+        End Try
     End Sub
 
     Private Sub mRdrMgr_RFIDTagsRead(sender As M5eControl, tags As List(Of RenleTro.RFID.ThingMagic.C1G2.RFIDTag)) Handles mRdrMgr.RFIDTagsRead
-        If InvokeRequired Then BeginInvoke(New M5eControl.RFIDTagsReadDelegate(AddressOf mRdrMgr_RFIDTagsRead), sender, tags) : Return
-        Select Case tags.Count
-            Case 0
-                StatusLabel.Text = "No tag found."
-            Case 1
-                mReadEPC = CType(tags(0).EPCData, EPCMemory)
-                EpcLabel.Text = mReadEPC.GetHexStringFull()
-                StatusLabel.Text = "Read. Put the tag to write alone in the field and press Duplicate."
-            Case Else
-                StatusLabel.Text = String.Format("{0} tags found. Leave only the tag to copy in the field.", tags.Count)
-        End Select
-        DuplicateButton.Enabled = mRdrMgr.IsConnected AndAlso mReadEPC IsNot Nothing
+        Try
+            If InvokeRequired Then BeginInvoke(New M5eControl.RFIDTagsReadDelegate(AddressOf mRdrMgr_RFIDTagsRead), sender, tags) : Return
+            Select Case tags.Count
+                Case 0
+                    StatusLabel.Text = "No tag found."
+                Case 1
+                    mReadEPC = CType(tags(0).EPCData, EPCMemory)
+                    EpcLabel.Text = mReadEPC.GetHexStringFull()
+                    StatusLabel.Text = "Read. Put the tag to write alone in the field and press Duplicate."
+                Case Else
+                    StatusLabel.Text = String.Format("{0} tags found. Leave only the tag to copy in the field.", tags.Count)
+            End Select
+            DuplicateButton.Enabled = mRdrMgr.IsConnected AndAlso mReadEPC IsNot Nothing
+        Catch ex As Exception
+            AppLogger.LogMsg(LogLevel.EXCEPT, "Exception for {0}", ex.Message)
+        End Try
     End Sub
 
     Private Sub mRdrMgr_WriteDataResponse(sender As M5eControl, success As Boolean, written As EPCMemory, message As String) Handles mRdrMgr.WriteDataResponse
-        If InvokeRequired Then BeginInvoke(New M5eControl.WriteDataResponseDelegate(AddressOf mRdrMgr_WriteDataResponse), sender, success, written, message) : Return
-        If success Then
-            StatusLabel.Text = "Duplicated " & written.GetHexStringFull() & "."
-        Else
-            StatusLabel.Text = "Duplicate failed: " & message
-            AppLogger.LogMsg(LogLevel.Warning, "Duplicate failed: {0}", message)
-        End If
-        DuplicateButton.Enabled = True
+        Try
+            If InvokeRequired Then BeginInvoke(New M5eControl.WriteDataResponseDelegate(AddressOf mRdrMgr_WriteDataResponse), sender, success, written, message) : Return
+            If success Then
+                StatusLabel.Text = "Duplicated " & written.GetHexStringFull() & "."
+            Else
+                StatusLabel.Text = "Duplicate failed: " & message
+            End If
+            DuplicateButton.Enabled = True
+        Catch ex As Exception
+            AppLogger.LogMsg(LogLevel.EXCEPT, "Exception for {0}", ex.Message)
+        End Try
     End Sub
 
 End Class

@@ -66,10 +66,9 @@ Public Class frmSearch
     Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
         MyBase.OnFormClosing(e)
 
-        If mControl IsNot Nothing Then
-            mControl.Shutdown()
-
-        End If
+        ' The control's handlers come off before it stops, so its last events don't reach the
+        ' closed window.
+        DisposeCurrentController()
     End Sub
 
     Private Sub CreateAndStartControl()
