@@ -10,13 +10,15 @@ Public NotInheritable Class AttachedReaders
     Public ReadOnly ReaderSerial As String = "RD" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpperInvariant()
     Public ReadOnly OtherSerial As String = "FT" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpperInvariant()
     Public ReadOnly TagFilePath As String = IO.Path.Combine(Folder, "tags.txt")
+    Private ReadOnly mIdentity As String
 
     ''' <summary>
-    ''' WithReader False lists the other device alone.
+    ''' WithReader False lists the other device alone. The module's serial line runs at Baud.
     ''' </summary>
-    Public Sub New(ByVal WithReader As Boolean, ByVal ParamArray TagLines() As String)
+    Public Sub New(ByVal WithReader As Boolean, ByVal Baud As Integer, ByVal ParamArray TagLines() As String)
         IO.Directory.CreateDirectory(Folder)
-        IO.File.WriteAllText(TagFilePath, StandInReader.Identity & String.Join(vbLf, TagLines) & vbLf)
+        mIdentity = StandInReader.Identity & "baud = " & Baud & vbLf
+        SetTags(TagLines)
         Dim Devices As String = OtherSerial & " | 04036001 | USB serial cable | 00000001 | none.txt" & vbLf
         If WithReader Then Devices &= ReaderSerial & " | 0403A629 | UHF reader | 5A3C0F11 | tags.txt" & vbLf
         Dim SettingsPath As String = IO.Path.Combine(Folder, "devices.txt")
@@ -24,6 +26,13 @@ Public NotInheritable Class AttachedReaders
         Environment.SetEnvironmentVariable(FTD2XX.D2XX.SettingsVariable, SettingsPath)
         Dim Status As RenleTro.FTDI.FTDI.StatusCode
         RenleTro.FTDI.FTDIUSBPort.Rescan(Status)
+    End Sub
+
+    ''' <summary>
+    ''' Puts these tags in the field, as a user editing the tag file would.
+    ''' </summary>
+    Public Sub SetTags(ByVal ParamArray TagLines() As String)
+        IO.File.WriteAllText(TagFilePath, mIdentity & String.Join(vbLf, TagLines) & vbLf)
     End Sub
 
     Public Function TagLines() As String()

@@ -1,11 +1,13 @@
 Imports System.Collections.Concurrent
 Imports System.Threading
+Imports RenleTro.FTDI
 Imports RenleTro.RFID.EPCglobal.TDS
 Imports RenleTro.RFID.ThingMagic
 
 ''' <summary>
 ''' Test helper: an M5eControl started on the attached stand-in reader, as the windows start it,
-''' with the events it raises collected for the test to wait on.
+''' with the events it raises collected for the test to wait on. The module runs at 9600 baud, the
+''' first rate the control tries.
 ''' </summary>
 Public NotInheritable Class ControlledReader
     Implements IDisposable
@@ -20,8 +22,16 @@ Public NotInheritable Class ControlledReader
     Private ReadOnly mReady As New ManualResetEvent(False)
 
     Public Sub New(ByVal ParamArray TagLines() As String)
-        Attached = New AttachedReaders(True, TagLines)
+        Me.New(Nothing, TagLines)
+    End Sub
+
+    ''' <summary>
+    ''' Setup changes the control before it starts.
+    ''' </summary>
+    Public Sub New(ByVal Setup As Action(Of M5eControl), ByVal ParamArray TagLines() As String)
+        Attached = New AttachedReaders(True, 9600, TagLines)
         Control.SerialNumber = Attached.ReaderSerial
+        If Setup IsNot Nothing Then Setup(Control)
         Control.Start()
         If Not mReady.WaitOne(20000) Then Throw New TimeoutException("The reader did not connect.")
     End Sub
@@ -33,6 +43,16 @@ Public NotInheritable Class ControlledReader
         Dim Item As T = Nothing
         Events.TryTake(Item, 10000)
         Return Item
+    End Function
+
+    ''' <summary>
+    ''' Stops the control and connects to its module directly at Baud.
+    ''' </summary>
+    Public Function TakeOver(ByVal Baud As Integer) As MercuryComm
+        Control.ShutdownWithWait(5000)
+        Dim Reader As New MercuryComm
+        Reader.Connect(New FTDIUSBConnection(Attached.ReaderSerial, Baud, FTDI.Data_Bits.BITS_8, FTDI.Parity.NONE, FTDI.Stop_Bits.STOP_BITS_1))
+        Return Reader
     End Function
 
     Private Sub OnInformation(ByVal sender As M5eControl, ByVal Info As ReaderInformation, ByVal Serial As String) Handles Control.ReaderInformationChange

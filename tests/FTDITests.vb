@@ -11,7 +11,7 @@ Public Class FTDITests
 
     <Fact>
     Public Sub TheReaderIsListedFoundByItsIdAndConnectedAtItsOwnRate()
-        Using Attached As New AttachedReaders(True, StandInReader.SerializedA)
+        Using Attached As New AttachedReaders(True, 115200, StandInReader.SerializedA)
             Dim Devices As List(Of FTDI.DeviceInfo) = Nothing, Status As FTDI.StatusCode, Count As UInteger
             Assert.True(FTDIUSBPort.GetNumberAttachedDevices(Count, Status))
             Assert.Equal(2UI, Count)

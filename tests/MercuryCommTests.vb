@@ -138,21 +138,21 @@ Public Class MercuryCommTests
 
     <Fact>
     Public Sub WritesReachTheTagTheFilterPicksAndStayInItsLine()
-        Using Rdr As New StandInReader(StandInReader.SerializedA, StandInReader.SerializedB)
+        Using Rdr As New StandInReader(StandInReader.SerializedA, StandInReader.Guarded)
             Dim Reader As MercuryComm = Rdr.Reader
-            Dim OnlyB As New SelectFilter(SelectContents.ByEPCMemoryBank, False, False, &H20, 96, Misc.HexStringToByteArray("E20034120000000000000002"))
-            Assert.True(Reader.C1G2WriteMemoryBank(2, MemoryBank.EPCMemory, &H12345678UI, OnlyB, New UInt16() {&HAAAA, &HBBBB}, 500))
-            Assert.StartsWith("EPC=3000.AAAABBBB0000000000000002 ", Rdr.TagLines()(1))
+            Dim TagD As New SelectFilter(SelectContents.ByEPCMemoryBank, False, False, &H20, 96, Misc.HexStringToByteArray("E20034120000000000000004"))
+            Assert.True(Reader.C1G2WriteMemoryBank(2, MemoryBank.EPCMemory, &H12345678UI, TagD, New UInt16() {&HAAAA, &HBBBB}, 500))
+            Assert.StartsWith("EPC=3000.AAAABBBB0000000000000004 ", Rdr.TagLines()(1))
             Assert.StartsWith("EPC=3000.E20034120000000000000001 ", Rdr.TagLines()(0))
 
-            ' B has access password 12345678, so a wrong one is refused.
-            Dim NowB As New SelectFilter(SelectContents.ByEPCMemoryBank, False, False, &H20, 32, New Byte() {&HAA, &HAA, &HBB, &HBB})
-            Assert.False(Reader.C1G2WriteMemoryBank(3, MemoryBank.UserMemory, 1, NowB, New UInt16() {&H1}, 500))
+            ' D has access password 12345678, so a wrong one is refused.
+            Dim NowD As New SelectFilter(SelectContents.ByEPCMemoryBank, False, False, &H20, 32, New Byte() {&HAA, &HAA, &HBB, &HBB})
+            Assert.False(Reader.C1G2WriteMemoryBank(3, MemoryBank.UserMemory, 1, NowD, New UInt16() {&H1}, 500))
             Assert.Equal(CUShort(Status.WrongPassword), Reader.LastStatusCode)
 
             ' Lock needs the access password too.
-            Assert.False(Reader.C1G2LockTag(1, &HC0, &H80, NowB, 500))
-            Assert.True(Reader.C1G2LockTag(&H12345678UI, &HC0, &H80, NowB, 500))
+            Assert.False(Reader.C1G2LockTag(1, &HC0, &H80, NowD, 500))
+            Assert.True(Reader.C1G2LockTag(&H12345678UI, &HC0, &H80, NowD, 500))
             Assert.Contains("LOCK=0080", Rdr.TagLines()(1))
 
             ' Without a filter the EPC write reaches the first tag and sets the PC length.

@@ -12,7 +12,8 @@ Public NotInheritable Class StandInReader
         "firmwaredate = 20190315" & vbLf & "regions = 1,6,8" & vbLf & "temperature = 34" & vbLf & "gpi = 1,0" & vbLf
 
     Public Const SerializedA As String = "EPC=3000.E20034120000000000000001 TID=E280110520017A3B00000001 PASS=DEADC0DE.00000000 RSSI=-45 ANT=1"
-    Public Const SerializedB As String = "EPC=3000.E20034120000000000000002 TID=E280110520017A3B00000002 PASS=00000000.12345678 RSSI=-60 ANT=2"
+    Public Const SerializedB As String = "EPC=3000.E20034120000000000000002 TID=E280110520017A3B00000002 RSSI=-60 ANT=2"
+    Public Const Guarded As String = "EPC=3000.E20034120000000000000004 TID=E280110520017A3B00000004 PASS=00000000.12345678 RSSI=-65 ANT=1"
     Public Const Unserialized As String = "EPC=3000.E20034120000000000000003 TID=E2003412013F000000000000 RSSI=-52 ANT=1"
 
     Public ReadOnly Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "standin-" & Guid.NewGuid().ToString("N"))

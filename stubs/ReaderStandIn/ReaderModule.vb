@@ -381,7 +381,8 @@ Namespace StandIn
         End Function
 
         ''' <summary>
-        ''' Puts the tags that answer into the buffer; a tag already there counts one more read.
+        ''' Puts the tags that answer into the buffer; a tag already there counts one more read, even
+        ''' where two tags carry one EPC.
         ''' </summary>
         Private Function Search(ByVal Filter As Func(Of FieldTag, Boolean), ByVal Bank As Byte?, ByVal Pointer As Integer, ByVal Count As Integer) As Integer
             Dim Found As Integer = 0
@@ -393,7 +394,7 @@ Namespace StandIn
                     Dim Memory() As UInt16 = Tag.Bank(Bank.Value)
                     If Memory IsNot Nothing AndAlso Pointer + Count <= Memory.Length Then Data = Memory.GetSubset(Pointer, Count)
                 End If
-                Dim Seen As BufferedTag = mBuffer.FirstOrDefault(Function(b) b.PC = Tag.PC AndAlso b.EPC.SequenceEqual(Words))
+                Dim Seen As BufferedTag = mBuffer.FirstOrDefault(Function(b) b.Tag.Line = Tag.Line)
                 If Seen IsNot Nothing Then
                     Seen.ReadCount = CByte(Math.Min(255, Seen.ReadCount + 1))
                     Continue For
