@@ -71,21 +71,6 @@ Namespace StandIn
             End Get
         End Property
 
-        Public ReadOnly Property Program As ProgramCodes
-            Get
-                Return mProgram
-            End Get
-        End Property
-
-        ''' <summary>
-        ''' The application sector as last written.
-        ''' </summary>
-        Public ReadOnly Property AppImage As Byte()
-            Get
-                Return mFlash(FlashMemorySector.AppFirmware)
-            End Get
-        End Property
-
         ''' <summary>
         ''' Takes bytes from the host, and answers each whole command frame among them. A piece of
         ''' a frame waits for the rest.
