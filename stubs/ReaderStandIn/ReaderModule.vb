@@ -373,21 +373,27 @@ Namespace StandIn
             Dim Found As Integer = 0
             For Each Tag As FieldTag In TagsInField().Where(Filter)
                 Found += 1
-                Dim Words() As UInt16 = Tag.EPCWords()
-                Dim Data() As UInt16 = Nothing
-                If Bank.HasValue Then
-                    Dim Memory() As UInt16 = Tag.Bank(Bank.Value)
-                    If Memory IsNot Nothing AndAlso Pointer + Count <= Memory.Length Then Data = Memory.GetSubset(Pointer, Count)
-                End If
-                Dim Seen As BufferedTag = mBuffer.FirstOrDefault(Function(b) b.Tag.Line = Tag.Line)
+                Dim Seen As BufferedTag = mBuffer.FirstOrDefault(Function(e) e.Tag.Line = Tag.Line)
                 If Seen IsNot Nothing Then
                     Seen.ReadCount = CByte(Math.Min(255, Seen.ReadCount + 1))
                     Continue For
                 End If
-                mBuffer.Add(New BufferedTag With {.Tag = Tag, .EPC = Words, .PC = Tag.PC, .Crc = Tag.StoredCRC(), .Data = Data, .ReadCount = 1,
-                                                 .TimeStamp = CUInt((DateTime.Now - mStarted).TotalMilliseconds)})
+                Dim Entry As BufferedTag = Sighting(Tag)
+                If Bank.HasValue Then
+                    Dim Memory() As UInt16 = Tag.Bank(Bank.Value)
+                    If Memory IsNot Nothing AndAlso Pointer + Count <= Memory.Length Then Entry.Data = Memory.GetSubset(Pointer, Count)
+                End If
+                mBuffer.Add(Entry)
             Next
             Return Found
+        End Function
+
+        ''' <summary>
+        ''' One read of a tag, now.
+        ''' </summary>
+        Private Function Sighting(ByVal Tag As FieldTag) As BufferedTag
+            Return New BufferedTag With {.Tag = Tag, .EPC = Tag.EPCWords(), .PC = Tag.PC, .Crc = Tag.StoredCRC(), .ReadCount = 1,
+                                         .TimeStamp = CUInt((DateTime.Now - mStarted).TotalMilliseconds)}
         End Function
 
         ''' <summary>
@@ -460,8 +466,7 @@ Namespace StandIn
                     Dim Flags As MetaDataFlags = CType(Rd.ReadUInt16(), MetaDataFlags)
                     Dim Tag As FieldTag = TagsInField().OrderByDescending(Function(t) t.RSSI).FirstOrDefault()
                     If Tag Is Nothing Then Return Reply(Cmd, Status.None)
-                    Dim Entry As New BufferedTag With {.Tag = Tag, .EPC = Tag.EPCWords(), .PC = Tag.PC, .Crc = Tag.StoredCRC(), .ReadCount = 1,
-                                                      .TimeStamp = CUInt((DateTime.Now - mStarted).TotalMilliseconds)}
+                    Dim Entry As BufferedTag = Sighting(Tag)
                     W.Write(CByte(&H20))
                     W.Write(CUShort(Flags))
                     WriteMetaData(W, Flags, Entry)
