@@ -199,9 +199,11 @@ Public Class MercuryCommTests
 
     <Fact>
     Public Sub FlashIsWrittenReadBackAndBootedInTheBootloaderOnly()
-        Using Rdr As New StandInReader()
+        Using Rdr As New StandInReader(StandInReader.SerializedA)
             Dim Reader As MercuryComm = Rdr.Reader
-            Dim Size As UInt32? = Nothing, Words() As UInt16 = Nothing
+            Dim Size As UInt32? = Nothing, Words() As UInt16 = Nothing, Count As Byte, Tags As List(Of RFIDTag) = Nothing
+            Assert.True(Reader.ReadTagMultiple(500, Count))
+            Assert.True(Reader.GetTagsInBuffer(MetaDataFlags.None, Tags))
             Assert.False(Reader.EraseFlashSector(&H8959121UI, FlashMemorySector.AppFirmware))
             Assert.Equal(CUShort(Status.WrongProgram), Reader.LastStatusCode)
 
@@ -217,6 +219,11 @@ Public Class MercuryCommTests
             Assert.True(Reader.VerifyImageCRC())
             Assert.True(Reader.BootFirmware())
             Assert.False(Reader.ReadFlash(FlashMemorySector.AppFirmware, 0, 1, Words))
+
+            ' The restarted module's buffer starts empty, so a new read lists the tag again.
+            Assert.True(Reader.ReadTagMultiple(500, Count))
+            Assert.True(Reader.GetTagsInBuffer(MetaDataFlags.None, Tags))
+            Assert.Equal("E20034120000000000000001", Tags.Single().EPCHexString)
         End Using
     End Sub
 

@@ -524,11 +524,14 @@ Partial Public Class frmInitialize
     End Sub
 
     Private Sub cb128bit_CheckedChanged(sender As Object, e As EventArgs) Handles Use128BitCheckBox.CheckedChanged
+        ' Under Mono a new mask empties Text, so the ID is put back after it.
+        Dim TagId As String = TagIdTextBox.Text
         If Use128BitCheckBox.Checked Then
             TagIdTextBox.Mask = "AAAAAAAAAAAAAAAAAAAAAAAAAAAAAAAA"
         Else
             TagIdTextBox.Mask = "AAAAAAAAAAAAAAAAAAAAAAAA"
         End If
+        TagIdTextBox.Text = TagId
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles ReadTagButton.Click

@@ -144,11 +144,16 @@ Namespace StandIn
                     End If
                     Return Reply(Cmd, W)
                 Case MsgOpCodes.BootFirmware
+                    ' A module that starts another program starts with an empty tag buffer.
                     If Not mAppImageValid Then Return Reply(Cmd, Status.ImageInvalid)
                     mProgram = ProgramCodes.Application
+                    mBuffer.Clear()
+                    mReadIndex = 0
                     Return Reply(Cmd, Status.Successful)
                 Case MsgOpCodes.StartBootloader
                     mProgram = ProgramCodes.Bootloader
+                    mBuffer.Clear()
+                    mReadIndex = 0
                     Return Reply(Cmd, Status.Successful)
                 Case MsgOpCodes.SetBaudRate
                     Dim Rate As Integer = CInt(Rd.ReadUInt32())
