@@ -58,6 +58,23 @@ Public Class FrameTests
     End Sub
 
     <Fact>
+    Public Sub CorruptRepliesAreDroppedAndLongRepliesParsed()
+        Dim Link As New PieceLink
+        Dim Protocol As New MercuryProtocol
+        Protocol.Connect(Link)
+        Dim Corrupt() As Byte = New MercuryRspFrame(MsgOpCodes.GetCurrentTemperature, 0US, New Byte() {34}).GetFrameBytes()
+        Corrupt(5) = 35
+        Dim LongReply() As Byte = New MercuryRspFrame(MsgOpCodes.GetTagsInBuffer, 0US, Enumerable.Repeat(CByte(7), 250).ToArray()).GetFrameBytes()
+        ' A corrupt reply, a false SOF in noise, then a reply of 250 data bytes.
+        Link.Arrive(Corrupt.Concat(New Byte() {&HFF, &H1, &H2, &H3, &H4, &H5, &H6}).Concat(LongReply).ToArray())
+
+        Dim Reply As MercuryRspFrame = MercuryRspFrame.TryCreate(Protocol.RxResponse(1000))
+        Assert.Equal(CByte(MsgOpCodes.GetTagsInBuffer), Reply.Command)
+        Assert.Equal(250, Reply.DataLength)
+        Assert.Null(Protocol.RxResponse(50))
+    End Sub
+
+    <Fact>
     Public Sub BankFiltersCarryAddressLengthAndDataAndTheNoFilterCarriesNone()
         Dim ByEpc As New SelectFilter(SelectContents.ByEPCMemoryBank, False, False, &H10, 16, New Byte() {&H30, &H0})
         Assert.True(ByEpc.HasFrameData)
@@ -68,6 +85,12 @@ Public Class FrameTests
         Assert.Equal(New Byte() {0, 0, 0, 0, 0, 8, &HE2}, Extended.GetDataForFrame())
 
         Assert.False(New SelectFilter().HasFrameData)
+
+        ' Inverted filters keep their options; an EPC filter never carries an address.
+        Dim Inverted As New SelectFilter(SelectContents.ByTIDMemoryBank, True, False, 4, 8, New Byte() {&H20})
+        Assert.Equal(New Byte() {0, 0, 0, 4, 8, &H20}, Inverted.GetDataForFrame())
+        Dim EpcExtended As New SelectFilter(CType(SEL_CONTENTS_EPC, SelectContents), False, True, 0, 8, New Byte() {&H30})
+        Assert.Equal(New Byte() {0, 8, &H30}, EpcExtended.GetDataForFrame())
     End Sub
 
 End Class

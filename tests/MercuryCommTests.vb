@@ -22,6 +22,12 @@ Public Class MercuryCommTests
             Dim Program As ProgramCodes
             Assert.True(Reader.GetCurrentProgram(Program))
             Assert.Equal(ProgramCodes.Application, Program)
+
+            ' Hardware 1221 has the same power range as 1220.
+            IO.File.WriteAllText(Rdr.TagFilePath, StandInReader.Identity.Replace("1120", "1221"))
+            Assert.True(Reader.GetBootLoaderVersion())
+            Assert.Equal(3.0, Reader.MinTxPower_dBm)
+            Assert.Equal(31.0, Reader.MaxTxPower_dBm)
         End Using
     End Sub
 
@@ -216,6 +222,9 @@ Public Class MercuryCommTests
             Assert.True(Reader.WriteFlashSector(&H2254410UI, &H100, FlashMemorySector.AppFirmware, New Byte() {1, 2, 3, 4}))
             Assert.True(Reader.ReadFlash(FlashMemorySector.AppFirmware, &HFE, 3, Words))
             Assert.Equal(New UInt16() {&HFFFF, &H102, &H304}, Words)
+            Assert.True(Reader.ModifyFlashSector(&H2254410UI, &H102, FlashMemorySector.AppFirmware, New Byte() {9, 9}))
+            Assert.True(Reader.ReadFlash(FlashMemorySector.AppFirmware, &HFE, 3, Words))
+            Assert.Equal(New UInt16() {&HFFFF, &H102, &H909}, Words)
             Assert.True(Reader.VerifyImageCRC())
             Assert.True(Reader.BootFirmware())
             Assert.False(Reader.ReadFlash(FlashMemorySector.AppFirmware, 0, 1, Words))

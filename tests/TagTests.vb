@@ -12,6 +12,7 @@ Public Class TagTests
         Dim Tag As New C1G2.RFIDTag
         Tag.EPCData = EPCEncodingFactory.Create(&H3000US, New UInt16() {&HE200, &H1, &HABCD, 0, 0, &H12})
         Tag.TagData = New UInt16() {&HE280, &H1105, &H2001}
+        Tag.GPIO = 3
 
         Assert.Equal("E2000001ABCD000000000012", Tag.EPCHexString)
         Assert.Equal("3000E2000001ABCD000000000012", Tag.FullEPCHexString)
@@ -22,6 +23,7 @@ Public Class TagTests
         Dim Copy As New C1G2.RFIDTag(Tag)
         Assert.Equal(Tag.FullEPCHexString, Copy.FullEPCHexString)
         Assert.NotSame(Tag.EPCData, Copy.EPCData)
+        Assert.Equal(3, Copy.GPIO)
     End Sub
 
     <Fact>

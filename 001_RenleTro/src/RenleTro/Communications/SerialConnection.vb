@@ -11,9 +11,9 @@ Namespace RenleTro.Communications
 
         Private ReadOnly mPort As SerialPort
 
-        Public Sub New(ByVal ComPort As String, ByVal BaudRate As Integer, ByVal Parity As Parity, ByVal DataBits As Integer, ByVal StopBits As StopBits)
+        Public Sub New(ByVal ComPort As String, ByVal BaudRate As Integer, ByVal Parity As Parity, ByVal DataBits As Integer, ByVal StopBits As StopBits, ByVal Handshake As Handshake)
             mPort = New SerialPort(ComPort, BaudRate, Parity, DataBits, StopBits)
-            mPort.Handshake = Handshake.None
+            mPort.Handshake = Handshake
         End Sub
 
         Public Overrides ReadOnly Property IsConnected As Boolean

@@ -135,14 +135,15 @@ Namespace RenleTro.RFID.ThingMagic
         End Property
         Public Function GetDataForFrame() As Byte()
             Dim MsgWrt As New ByteWriter
-            Dim OptionByte As Byte = CByte(SelectOptions)
+            ' The stored options already carry both flag bits, so they are masked off first.
+            Dim OptionByte As Byte = CByte(CUInt(SelectOptions) And 63)
             If SelectInvert Then OptionByte += 128
             If SelectExtendedData Then OptionByte += 64
             ' Masking with 31 drops the invert and extended-data bits, so the case matches on the
             ' contents type alone.
             Select Case CUInt(SelectOptions) And 31
                 Case SEL_CONTENTS_EPC, SEL_CONTENTS_TAG, SEL_CONTENTS_USER, SEL_CONTENTS_RESERVE, SelectContents.ByTIDMemoryBank, SelectContents.ByEPCMemoryBank
-                    If SelectOptions = SEL_CONTENTS_EPC Then
+                    If (CUInt(SelectOptions) And 31) = SEL_CONTENTS_EPC Then
                     Else
                         ' Every type except EPC writes the 4-byte address first.
                         MsgWrt.Write(SelectAddress)
@@ -262,7 +263,7 @@ Namespace RenleTro.RFID.ThingMagic
         ''' Whole frame size on the wire: SOF, length and command are 3 bytes, a reply adds a 2-byte
         ''' status, and the CRC adds 2. Example: a command with 4 data bytes is 3 + 4 + 2 = 9.
         ''' </summary>
-        Public ReadOnly Property Length As Byte
+        Public ReadOnly Property Length As Integer
             Get
                 If mStatusAvailable Then
                     Return 5 + mData.Length + 2
@@ -389,6 +390,11 @@ Namespace RenleTro.RFID.ThingMagic
             If DataLen > ReadStream.Length - ReadStream.Position - 2 Then Return Nothing
             Result.mData = ReadStream.ReadBytes(DataLen)
             Dim CRC As UInt16 = ReadStream.ReadUInt16
+            If CRC <> CalcCRC(Data, 1, Result.Length - 3) Then
+                ' A corrupt frame or a false SOF: drop that 0xFF and look for the next frame.
+                Data = Data.GetSubset(1, Data.Length - 1)
+                Return Parse(Data, IsReply)
+            End If
             Dim Remainder As Integer = CInt(ReadStream.Length - ReadStream.Position)
             Dim NewData(Remainder - 1) As Byte
             ' Result.Length counts the SOF, header, status and CRC, which is exactly how many
@@ -500,9 +506,9 @@ Namespace RenleTro.RFID.ThingMagic
             Connect(NewConnector)
         End Sub
 
-        Public Sub ConnectSerial(ByVal ComPort As String, ByVal BaudRate As Integer, Optional ByVal Parity As System.IO.Ports.Parity = System.IO.Ports.Parity.None, Optional ByVal DataBits As Integer = 8, Optional ByVal StopBits As IO.Ports.StopBits = IO.Ports.StopBits.One)
+        Public Sub ConnectSerial(ByVal ComPort As String, ByVal BaudRate As Integer, Optional ByVal Parity As System.IO.Ports.Parity = System.IO.Ports.Parity.None, Optional ByVal DataBits As Integer = 8, Optional ByVal StopBits As IO.Ports.StopBits = IO.Ports.StopBits.One, Optional ByVal Handshake As IO.Ports.Handshake = IO.Ports.Handshake.None)
             Disconnect()
-            Dim NewConnector As New Communications.SerialConnection(ComPort, BaudRate, Parity, DataBits, StopBits)
+            Dim NewConnector As New Communications.SerialConnection(ComPort, BaudRate, Parity, DataBits, StopBits, Handshake)
             Connect(NewConnector)
         End Sub
 

@@ -110,7 +110,7 @@ Partial Public Class MercuryComm
             Select Case mReaderInformation.HardwareVersion
                 Case &H1120, &H1121, &H1122, &H1123
                     Return 33.0
-                Case &H1220
+                Case &H1220, &H1221
                     Return 31.0
                 Case &H1320, &H1321
                     Return 37.0

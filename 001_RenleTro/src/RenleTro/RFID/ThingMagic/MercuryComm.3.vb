@@ -72,7 +72,7 @@ Partial Public Class MercuryComm
                     mReaderInformation = New ReaderInformation
                     ' Dots go in at fixed positions of the hex text, each index counting the dots
                     ' already added. &H12030400 gives "12.0.3.0400".
-                    mReaderInformation.BootloaderVersion = rdr.ReadUInt32().ToString("X").Insert(2, ".").Insert(4, ".").Insert(6, ".")
+                    mReaderInformation.BootloaderVersion = rdr.ReadUInt32().ToString("X8").Insert(2, ".").Insert(4, ".").Insert(6, ".")
                     'Module's hardware version
                     mReaderInformation.HardwareVersion = rdr.ReadUInt32()
                     'Module (application) firmware compile date
@@ -266,6 +266,12 @@ Partial Public Class MercuryComm
             Not Sector = FlashMemorySector.BootFirmware Then
             Throw New ArgumentException("Flash Sector is not valid.", "Sector")
         End If
+        Dim bw As New Utility.ByteWriter(True)
+        bw.Write(Password)
+        bw.Write(StartAddress)
+        bw.Write(CByte(Sector))
+        bw.Write(Data)
+        Cmd.SetData(bw.Data)
         If TxCmdRxRsp(Cmd, RxRsp) Then
             StatusOk = (RxRsp.Status = StatusCode.Successful)
         End If
@@ -490,7 +496,7 @@ Partial Public Class MercuryComm
         Dim RxRsp As MercuryRspFrame = Nothing
         Dim bw As New Utility.ByteWriter(True)
         bw.Write(CByte(TagFilter.SelectOptions))
-        bw.Write(CUShort(AntennaSelection.CONFIGURED_ANTENNA))
+        bw.Write(CUShort(SearchFlags))
 
         bw.Write(Timeout_ms)
         bw.Write(AccessPassword)
@@ -567,8 +573,8 @@ Partial Public Class MercuryComm
         ' Should return Read_Index and Write_Index.
         Dim Read_Index As UInt16, Write_Index As UInt16
         Dim TagsRead As Boolean
-        Read_Index = &H10
-        Write_Index = &H20
+        Read_Index = 0
+        Write_Index = 0
         TagsRead = False
         TagsInBuffer = 0
         If GetNumberTagsInBuffer(Read_Index, Write_Index) Then
@@ -1208,13 +1214,13 @@ Partial Public Class MercuryComm
     End Function
 
     Public Function GetSerialNumber(ByRef SerialNumber As String) As Boolean
-        Dim StatusOk As Boolean = True
+        Dim StatusOk As Boolean = False
         Dim RxData() As Byte = Nothing
         Dim RecordLen As Byte = &HFF
         SerialNumber = Nothing
         ' The first reply byte is the record length and exactly that many bytes must follow,
         ' decoded as UTF-8. A length of 10 needs an 11-byte reply.
-        If GetHardwareVersion(&H2, RxData) Then
+        If GetHardwareVersion(&H2, RxData) AndAlso RxData.Length > 0 Then
             RecordLen = RxData(0)
             If RxData.Length = RecordLen + 1 Then
                 SerialNumber = Encoding.UTF8.GetString(Utility.ArrayEx.GetSubset(RxData, 1, RecordLen))

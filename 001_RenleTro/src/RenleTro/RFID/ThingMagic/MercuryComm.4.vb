@@ -78,7 +78,7 @@ Partial Public Class MercuryComm
         If IsConnected Then
             Throw New InvalidOperationException("Reader is already connected.")
         End If
-        mMe.ConnectSerial(mPortName, mBaudRate, System.IO.Ports.Parity.None, 8, System.IO.Ports.StopBits.One)
+        mMe.ConnectSerial(mPortName, mBaudRate, mParity, mDataBits, mStopBits, mHandShake)
         Dim Connected As Boolean = InitializeConnection()
     End Sub
 

@@ -69,6 +69,7 @@ Namespace RenleTro.RFID.ThingMagic.C1G2
             ProtocolID = Value.ProtocolID
             TagDataLength = Value.TagDataLength
             TagData = ArrayEx.Clone(Value.TagData)
+            GPIO = Value.GPIO
             Gen2TagAccessStatus = Value.Gen2TagAccessStatus
             Gen2AccessDataError = Value.Gen2AccessDataError
             Gen2WriteResult = Value.Gen2WriteResult
