@@ -19,6 +19,7 @@ Public NotInheritable Class ControlledReader
     Public ReadOnly KillResults As New BlockingCollection(Of Tuple(Of Boolean, String))
     Public ReadOnly MassRecords As New BlockingCollection(Of TagRecord)
     Public ReadOnly FlashReports As New BlockingCollection(Of Tuple(Of Integer, String))
+    Public ReadOnly States As New BlockingCollection(Of M5eControl.CtrlState)
     Private ReadOnly mReady As New ManualResetEvent(False)
 
     Public Sub New(ByVal ParamArray TagLines() As String)
@@ -77,6 +78,10 @@ Public NotInheritable Class ControlledReader
 
     Private Sub OnMassWrite(ByVal sender As Object, ByVal Record As TagRecord, ByVal Status As Boolean, ByVal Message As String) Handles Control.MassTagWriteResult
         MassRecords.Add(Record)
+    End Sub
+
+    Private Sub OnState(ByVal sender As M5eControl, ByVal State As M5eControl.CtrlState) Handles Control.StatusChange
+        States.Add(State)
     End Sub
 
     Private Sub OnFlash(ByVal Percent As Integer, ByVal Message As String) Handles Control.FlashingFWStatus

@@ -66,15 +66,39 @@ Public Class M5eControlTests
     End Sub
 
     <Fact>
-    Public Sub RewriteCopiesTheReadTagsEpcWithItsPcOntoTheNextTag()
-        Using Rdr As New ControlledReader("EPC=3400.AAAA0000000000000000BBBB TID=E280110520017A3B00000009 RSSI=-40 ANT=1")
+    Public Sub RewriteCopiesTheReadTagsEpcWithItsPcAndKeepsTheSerialWordsOfTheNextTag()
+        Using Rdr As New ControlledReader("EPC=3400.AAAA1111111111111111BBBB TID=E280110520017A3B00000009 RSSI=-40 ANT=1")
             Rdr.Control.ReadTag(500)
             Dim Original As EPCMemory = CType(ControlledReader.NextOf(Rdr.TagBatches).Single().EPCData, EPCMemory)
 
             Rdr.Attached.SetTags(StandInReader.SerializedB)
             Rdr.Control.StartReWriteTag(5000, Original)
             Assert.True(ControlledReader.NextOf(Rdr.WriteResults).Item1)
-            Assert.StartsWith("EPC=3400.AAAA0000000000000000BBBB TID=E280110520017A3B00000002 ", Rdr.Attached.TagLines()(0))
+            Assert.StartsWith("EPC=3400.AAAA11111111000000000002 TID=E280110520017A3B00000002 ", Rdr.Attached.TagLines()(0))
+
+            Rdr.Attached.SetTags(StandInReader.SerializedB)
+            Rdr.Control.StartWriteTag(5000, Original)
+            Assert.True(ControlledReader.NextOf(Rdr.WriteResults).Item1)
+            Assert.StartsWith("EPC=3400.AAAA1111111111111111BBBB ", Rdr.Attached.TagLines()(0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AReadThatTimedOutReportsReadingAgainWhenRestarted()
+        Using Rdr As New ControlledReader(StandInReader.SerializedA)
+            Dim Reaches = Function(State As M5eControl.CtrlState) As Boolean
+                              Dim Seen As M5eControl.CtrlState
+                              While Rdr.States.TryTake(Seen, 5000)
+                                  If Seen = State Then Return True
+                              End While
+                              Return False
+                          End Function
+            Rdr.Control.StartReadTag(300)
+            Assert.True(Reaches(M5eControl.CtrlState.ReadingTag))
+            Assert.True(Reaches(M5eControl.CtrlState.Idle))
+            Rdr.Control.StartReadTag(-1)
+            Assert.True(Reaches(M5eControl.CtrlState.ReadingTag))
+            Assert.True(Rdr.Control.StopReadTagWithWait(3000))
         End Using
     End Sub
 

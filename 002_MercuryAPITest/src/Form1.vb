@@ -125,9 +125,9 @@ Public Class Form1
 
 	Private Function TryConnectPort(ByVal port As String, ByVal rate As Integer) As Boolean
 
-		' A name containing a digit is opened as a serial port. Anything else is treated as an
+		' A name the system lists as a serial port is opened as one. Anything else is treated as an
 		' FTDI serial number and opened at 8 data bits, no parity, 1 stop bit.
-		If System.Text.RegularExpressions.Regex.IsMatch(PortComboBox.Text, "\d+") Then
+		If System.IO.Ports.SerialPort.GetPortNames().Contains(PortComboBox.Text) Then
 			'set baud rate, because Connect(string) doesn't accept rates in the string
 			ReaderSingleton.BaudRate = rate
 			ReaderSingleton.Connect(PortComboBox.Text)
@@ -175,6 +175,7 @@ Public Class Form1
 			Me.TagReadGroupBox.Enabled = False
 			ForceBootloader()
 			ConnectButton.Text = "Connect"
+			ReaderStatusLabel.Text = "NOT CONNECTED"
 			UpdateVersionInformation()
 			PortComboBox.Enabled = True
 			WriteIdButton.Enabled = False
@@ -188,6 +189,9 @@ Public Class Form1
 				UpdateVersionInformation()
 				PortComboBox.Enabled = False
 				WriteIdButton.Enabled = True
+			Else
+				' A port that opened but failed a later setup step is closed again.
+				ForceBootloader()
 			End If
 		End If
 	End Sub
@@ -237,13 +241,13 @@ Public Class Form1
 
 	Private Sub btnWriteID_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WriteIdButton.Click
 
-		' get value of ID txtbox to assign without hyphens
-		ID = Me.TagIdTextBox.Text.Replace("-", "").PadRight(12, "0"c)
+		' get value of ID txtbox to assign without separators
+		ID = New String(Me.TagIdTextBox.Text.Where(AddressOf Uri.IsHexDigit).ToArray()).PadRight(24, "0"c)
 
 		' convert to UInt16 array
 		Dim reader As New ByteReader(Misc.HexStringToByteArray(ID))
-		' Six 16-bit words are written from word 0 of the EPC bank. Input shorter than 12
-		' characters is right-padded with "0" first.
+		' Six 16-bit words are written from word 0 of the EPC bank. Input shorter than 24 hex
+		' digits is right-padded with "0" first.
 		Dim buf() As UInt16 = reader.ReadUInt16Array(6)
 
 		If Not ReaderSingleton Is Nothing Then

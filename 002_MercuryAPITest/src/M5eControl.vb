@@ -736,6 +736,7 @@ Public Class M5eControl
                 mPollReaderEvent.Reset()
                 mWriteTagEvent.Reset()
                 mMassTagClearEvent.Reset()
+                mCurrentState = CtrlState.Idle
 
                 RaiseEvent StatusChange(Me, CtrlState.Idle)
                 RaiseEvent RFIDProcessTimeout(Me)
@@ -1156,8 +1157,11 @@ Public Class M5eControl
                     Return False
                 Else
 
-                    ' The whole EPCMemory image is written from word 0 of the EPC bank.
-                    Succeeded = mMercuryComm.C1G2WriteMemoryBank(1, C1G2.MemoryBank.EPCMemory, 0, TagData.GetFullData())
+                    ' The whole EPCMemory image is written from word 0 of the EPC bank. A rewrite
+                    ' keeps words 4 to 6, the serial words, from the tag's current EPC.
+                    Dim Words() As UInt16 = TagData.GetFullData()
+                    If mTagRewrite Then Array.Copy(TagsFound(0).FullEPC, 4, Words, 4, 3)
+                    Succeeded = mMercuryComm.C1G2WriteMemoryBank(1, C1G2.MemoryBank.EPCMemory, 0, Words)
 
                     If (Succeeded = True) Then
                         Return True
@@ -1343,10 +1347,11 @@ Public Class M5eControl
                     End If
                 End If
 
-                ' MassTagRead is raised on first sight whatever the outcome. MassTagWriteResult is
-                ' raised only on success; a failure just leaves WriteError, which is retried on
+                ' MassTagRead is raised on first sight whatever the outcome, then MassTagWriteResult
+                ' for a successful write; a failure just leaves WriteError, which is retried on
                 ' the next sighting.
                 RaiseMassTagRead(ReadTagRec)
+                If ReadTagRec.Status = TagRecord.TagStatus.WriteSuccess Then RaiseMassTagWriteResult(ReadTagRec)
                 mMassTagMgr.UpsertTagRecord(ReadTagRec)
 
             Else

@@ -75,7 +75,7 @@ Public Class frmDuplicate
     Private Sub DuplicateButton_Click(sender As Object, e As EventArgs) Handles DuplicateButton.Click
         StatusLabel.Text = "Writing " & mReadEPC.GetHexStringFull() & "..."
         DuplicateButton.Enabled = False
-        mRdrMgr.StartReWriteTag(5000, mReadEPC)
+        mRdrMgr.StartWriteTag(5000, mReadEPC)
     End Sub
 
     Private Sub mRdrMgr_ConnectionStatusChanged(connected As Boolean) Handles mRdrMgr.ConnectionStatusChanged

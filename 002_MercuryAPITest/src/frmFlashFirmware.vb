@@ -120,9 +120,10 @@ Public Class frmFlashFirmware
         If FTDIUSBPort.GetDeviceList(FTDIDevices, iStat) Then
             For Each device As FTDI.DeviceInfo In FTDIDevices
                 If device.ID = GEMINI_UHF_PID OrElse device.ID = M6e_DevKit_PID Then
-                    ' This is called for every matching device, not just the first.
+                    ' Only the first matching device is started.
                     InitUsbReader(device.SerialNumber)
                     foundDev = True
+                    Exit For
                 End If
             Next
         End If

@@ -344,7 +344,7 @@ Partial Class frmInitialize
         Me.ReadTagButton.Name = "Button1"
         Me.ReadTagButton.Size = New System.Drawing.Size(113, 23)
         Me.ReadTagButton.TabIndex = 84
-        Me.ReadTagButton.Text = "Inventory & Kill"
+        Me.ReadTagButton.Text = "Inventory && Kill"
         Me.ReadTagButton.UseVisualStyleBackColor = True
         '
         'KillSelectedTagButton

@@ -330,7 +330,7 @@ Partial Public Class frmInitialize
     End Sub
 
     Private Sub btnInventoryWTID_Click(sender As System.Object, e As System.EventArgs) Handles InventoryWithTidButton.Click
-        If (mRdrMgr.IsConnected) Then
+        If (mRdrMgr.IsIdle) Then
             mRdrMgr.StartReadWithTID(-1)
         Else
             mRdrMgr.StopReadTagWithWait(1500)

@@ -189,7 +189,7 @@ Public Class frmMassTagClear
             SetupMassTagReadTagListView(aMT)
 
         Catch ex As Exception
-
+            AppLogger.LogMsg(LogLevel.Error, "Unable to update the tag list - {0}", ex.Message)
         End Try
     End Sub
 
@@ -200,7 +200,7 @@ Public Class frmMassTagClear
             SetupMassTagReadTagListView(aMT)
 
         Catch ex As Exception
-
+            AppLogger.LogMsg(LogLevel.Error, "Unable to update the tag list - {0}", ex.Message)
         End Try
     End Sub
 
@@ -211,7 +211,7 @@ Public Class frmMassTagClear
             SetupMassTagReadTagListView(aMT)
 
         Catch ex As Exception
-
+            AppLogger.LogMsg(LogLevel.Error, "Unable to update the tag list - {0}", ex.Message)
         End Try
     End Sub
 
