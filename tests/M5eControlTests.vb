@@ -152,7 +152,7 @@ Public Class M5eControlTests
     <Fact>
     Public Sub FlashSendsTheImageWithProgressAndTheModuleHoldsIt()
         Using Rdr As New ControlledReader(StandInReader.SerializedA)
-            Dim Image() As Byte = AppResources.FirmwareResources.M5eFW_1_7_5_3
+            Dim Image() As Byte = Global.MercuryAPITest.My.Resources.M5eFW_1_7_5_3
             Rdr.Control.FlashFirmware(New IO.MemoryStream(Image))
             Dim Percents As New List(Of Integer)
             Dim Report As Tuple(Of Integer, String)
@@ -178,7 +178,7 @@ Public Class M5eControlTests
     <Fact>
     Public Sub AnImageWithAWrongMagicWordIsNotFlashed()
         Using Rdr As New ControlledReader(StandInReader.SerializedA)
-            Dim Image() As Byte = AppResources.FirmwareResources.NanoFW_1_9_0_1B
+            Dim Image() As Byte = Global.MercuryAPITest.My.Resources.NanoFW_1_9_0_1B
             Image(0) = &H0
             Rdr.Control.FlashFirmware(New IO.MemoryStream(Image))
             Assert.Equal("Starting Firmware Flash...", ControlledReader.NextOf(Rdr.FlashReports).Item2)

@@ -305,11 +305,11 @@ Public Class frmFlashFirmware
         Dim mstrm As MemoryStream
         Select Case mHwVersion
             Case HardwareVersions.Module, HardwareVersions.Devkit
-                mstrm = New MemoryStream(AppResources.FirmwareResources.M5eFW_1_7_5_3)
+                mstrm = New MemoryStream(My.Resources.M5eFW_1_7_5_3)
             Case HardwareVersions.Nano
-                mstrm = New MemoryStream(AppResources.FirmwareResources.NanoFW_1_9_0_1B)
+                mstrm = New MemoryStream(My.Resources.NanoFW_1_9_0_1B)
             Case HardwareVersions.Micro
-                mstrm = New MemoryStream(AppResources.FirmwareResources.MicroFW_1_B_2_5)
+                mstrm = New MemoryStream(My.Resources.MicroFW_1_B_2_5)
             ' Hardware with no bundled image returns without touching the reader.
             Case Else
                 'not supported return

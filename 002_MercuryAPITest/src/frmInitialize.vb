@@ -1,4 +1,3 @@
-Imports AppResources
 Imports RenleTro.FTDI
 Imports RenleTro.Logger
 Imports RenleTro.RFID
@@ -84,22 +83,22 @@ Partial Public Class frmInitialize
         ' device selection made during the rescan.
         RescanComPorts()
 
-        AutoIncrementCheckBox.Checked = ApplicationSettings.Settings.AutoIncrement
-        PortComboBox.SelectedIndex = PortComboBox.FindString(ApplicationSettings.Settings.COMPort)
+        AutoIncrementCheckBox.Checked = My.Settings.AutoIncrement
+        PortComboBox.SelectedIndex = PortComboBox.FindString(My.Settings.COMPort)
         ' Settings store power in hundredths of a dBm, and integer division truncates: 1850 gives
         ' 18. NumericUpDown throws if the result is outside the 10 to 23 designer range. Setting
         ' Value also raises ValueChanged, which pushes the power to mRdrMgr.
-        TxPowerInput.Value = New Decimal(ApplicationSettings.Settings.TXPower \ 100)
-        PcTextBox.Text = ApplicationSettings.Settings.LastPC
-        TagIdTextBox.Text = ApplicationSettings.Settings.LastTagID
+        TxPowerInput.Value = New Decimal(My.Settings.TXPower \ 100)
+        PcTextBox.Text = My.Settings.LastPC
+        TagIdTextBox.Text = My.Settings.LastTagID
 
     End Sub
 
     Private Sub Form1_FormClosing(sender As System.Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
-        ApplicationSettings.Settings.AutoIncrement = AutoIncrementCheckBox.Checked
+        My.Settings.AutoIncrement = AutoIncrementCheckBox.Checked
         ' Inverse of the load conversion: 18 dBm is stored as 1800.
-        ApplicationSettings.Settings.TXPower = Convert.ToUInt16(TxPowerInput.Value * 100)
-        ApplicationSettings.Settings.COMPort = PortComboBox.Text
+        My.Settings.TXPower = Convert.ToUInt16(TxPowerInput.Value * 100)
+        My.Settings.COMPort = PortComboBox.Text
 
         If mRdrMgr IsNot Nothing Then mRdrMgr.Shutdown()
     End Sub
@@ -394,7 +393,7 @@ Partial Public Class frmInitialize
         TagIdTextBox.Text = AddOneAndReturnArray(mIncrementing, 0)
 
         ' The tag ID is saved here on every increment, not in Form1_FormClosing.
-        ApplicationSettings.Settings.LastTagID = TagIdTextBox.Text
+        My.Settings.LastTagID = TagIdTextBox.Text
     End Sub
 
     Private Sub StatusLabel_TextChanged(sender As System.Object, e As System.EventArgs) Handles StatusLabel.TextChanged
@@ -431,7 +430,7 @@ Partial Public Class frmInitialize
 
     Private Sub cbAutoIncrement_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles AutoIncrementCheckBox.CheckedChanged
         ' Saved immediately, and again in Form1_FormClosing.
-        ApplicationSettings.Settings.AutoIncrement = AutoIncrementCheckBox.Checked
+        My.Settings.AutoIncrement = AutoIncrementCheckBox.Checked
     End Sub
 
 #End Region

@@ -79,18 +79,18 @@ Public Class frmMassTagClear
 
         ' FindString returns -1 when the saved port is not listed. That clears the selection that
         ' PopulateCOMPorts may have just made, and Connect then asks for a port.
-        PortComboBox.SelectedIndex = PortComboBox.FindString(AppResources.ApplicationSettings.Settings.COMPort)
+        PortComboBox.SelectedIndex = PortComboBox.FindString(My.Settings.COMPort)
         ' The setting is stored in hundredths of dBm and integer-divided here, so 1850 loads as
         ' 18. A result outside the control's 10 to 23 range makes NumericUpDown throw.
-        TxPowerUpDown.Value = AppResources.ApplicationSettings.Settings.TXPower \ 100
+        TxPowerUpDown.Value = My.Settings.TXPower \ 100
 
     End Sub
 
     Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
         MyBase.OnClosing(e)
         ' This is the reverse of the load scaling, so 18 dBm is saved as 1800.
-        AppResources.ApplicationSettings.Settings.TXPower = TxPowerUpDown.Value * 100
-        AppResources.ApplicationSettings.Settings.COMPort = PortComboBox.Text
+        My.Settings.TXPower = TxPowerUpDown.Value * 100
+        My.Settings.COMPort = PortComboBox.Text
         ' Settings are written before the reader is shut down.
         If mRdrMgr IsNot Nothing Then mRdrMgr.Shutdown()
     End Sub

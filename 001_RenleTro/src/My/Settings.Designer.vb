@@ -80,15 +80,15 @@ Namespace My
     End Class
 End Namespace
 
-Namespace AppResources
+Namespace My
 
     <Global.Microsoft.VisualBasic.HideModuleNameAttribute(), _
      Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
      Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute()> _
-    Public Module ApplicationSettings
+    Friend Module MySettingsProperty
 
         <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")> _
-        Public ReadOnly Property Settings() As Global.My.MySettings
+        Friend ReadOnly Property Settings() As Global.My.MySettings
             Get
                 Return Global.My.MySettings.Default
             End Get

@@ -10,12 +10,26 @@ Namespace My
             If Not SaveMySettingsOnExit Then Return
             ' Mono saves a value that was read but never set as empty, which would lose LastPC's
             ' default; setting each value to itself keeps it.
-            For Each Value As Configuration.SettingsPropertyValue In AppResources.ApplicationSettings.Settings.PropertyValues
+            For Each Value As Configuration.SettingsPropertyValue In My.Settings.PropertyValues
                 Value.PropertyValue = Value.PropertyValue
             Next
-            AppResources.ApplicationSettings.Settings.Save()
+            My.Settings.Save()
         End Sub
 
     End Class
+
+    ''' <summary>
+    ''' My.Settings: the settings class lives in the reader library.
+    ''' </summary>
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
+    Friend Module MySettingsProperty
+
+        Friend ReadOnly Property Settings() As Global.My.MySettings
+            Get
+                Return Global.My.MySettings.Default
+            End Get
+        End Property
+
+    End Module
 
 End Namespace

@@ -93,6 +93,13 @@ Namespace My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property M5eFW_1_7_5_3() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("M5eFW_1_7_5_3", resourceCulture)
+                Return CType(obj, Byte())
+            End Get
+        End Property
+
         Friend ReadOnly Property MRdrMgrConnectionStatusChangedNotConnected() As String
             Get
                 Return ResourceManager.GetString("MRdrMgrConnectionStatusChangedNotConnected", resourceCulture)
@@ -117,9 +124,23 @@ Namespace My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property MicroFW_1_B_2_5() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("MicroFW_1_B_2_5", resourceCulture)
+                Return CType(obj, Byte())
+            End Get
+        End Property
+
         Friend ReadOnly Property NA() As String
             Get
                 Return ResourceManager.GetString("NA", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property NanoFW_1_9_0_1B() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("NanoFW_1_9_0_1B", resourceCulture)
+                Return CType(obj, Byte())
             End Get
         End Property
 
