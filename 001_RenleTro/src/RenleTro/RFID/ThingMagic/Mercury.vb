@@ -33,12 +33,12 @@ Namespace RenleTro.RFID.ThingMagic
         Public Function IsValidRFPower(ByVal RFPower_cdBm As UShort) As Boolean
             ' Accepts 1000 to 2700 cdBm inclusive, from the M5eC minimum to the M6e Nano maximum,
             ' whatever the module model.
-            Return (CUInt(MinTxPower_cdBm_M5eC) > RFPower_cdBm) = False And (RFPower_cdBm > CUInt(MaxTxPower_cdBm_M6e_Nano)) = False
+            Return MinTxPower_cdBm_M5eC <= RFPower_cdBm AndAlso RFPower_cdBm <= MaxTxPower_cdBm_M6e_Nano
         End Function
 
         Public Function IsValidRFPower(ByVal RFPower_dBm As Double) As Boolean
             ' Accepts 10 to 27 dBm inclusive, the same bounds as the cdBm overload.
-            Return (MinTxPower_dBm_M5eC <= RFPower_dBm) = True And (RFPower_dBm <= MaxTxPower_dBm_M6e_Nano) = True
+            Return MinTxPower_dBm_M5eC <= RFPower_dBm AndAlso RFPower_dBm <= MaxTxPower_dBm_M6e_Nano
         End Function
 
         ''' <summary>
@@ -306,8 +306,7 @@ Namespace RenleTro.RFID.ThingMagic
         End Sub
 
         Public Overrides Function ToString() As String
-            Dim ret As String = Nothing
-            ret = String.Format("SOF:{0},RAW_LEN:{1},CMD:{2}", CByte(SOF), Me.DataLength, Me.mCmdCode)
+            Dim ret As String = String.Format("SOF:{0},RAW_LEN:{1},CMD:{2}", SOF, Me.DataLength, Me.mCmdCode)
             If mStatusAvailable Then ret = ret.Replace(",DATA", "") + String.Format(",STATUS:0x{0:x4}", mStatus)
             If mData IsNot Nothing Then ret += mData.AsString("DATA:", ",")
             Return ret
@@ -364,7 +363,7 @@ Namespace RenleTro.RFID.ThingMagic
         Public Shared Function Parse(ByRef Data As Byte(), ByVal IsReply As Boolean) As MercuryFrame
             ' Smallest complete frame: SOF, length, command and a 2-byte CRC make 5 bytes, and a
             ' reply adds a 2-byte status for 7.
-            Dim MinLen As Integer = CInt(IIf(IsReply, 7, 5))
+            Dim MinLen As Integer = If(IsReply, 7, 5)
             If Data Is Nothing OrElse Data.Length < MinLen Then Return Nothing
             Dim Result As New MercuryFrame
             ' This must be set before Result.Length is read below, since Length adds the two
@@ -379,9 +378,9 @@ Namespace RenleTro.RFID.ThingMagic
                 Data = Data.GetSubset(StartIdx, Data.Length - StartIdx)
                 If Data.Length < MinLen Then Return Nothing
             End If
-            Dim ReadStream As ByteReader = New ByteReader(Data) 'Drop the SOF
+            Dim ReadStream As New ByteReader(Data)
             ' The first byte read is the SOF itself; the data length byte comes next.
-            Dim FrameLen As Byte = ReadStream.ReadByte
+            ReadStream.ReadByte()
             Dim DataLen As Integer = ReadStream.ReadByte
             Result.mCmdCode = ReadStream.ReadByte
             If IsReply Then Result.mStatus = ReadStream.ReadUInt16
@@ -495,7 +494,7 @@ Namespace RenleTro.RFID.ThingMagic
             ' missed.
             AddHandler mStreamInterface.DataRx, AddressOf DataRxCallback
             ' The result of Connect is ignored, so check IsConnected afterwards.
-            If Not Connector.IsConnected Then Dim result As Boolean = Connector.Connect()
+            If Not Connector.IsConnected Then Connector.Connect()
         End Sub
 
         Public Sub ConnectEthernet(ByVal IPAddress As String, Optional ByVal Port As Integer = 4000)
@@ -529,10 +528,10 @@ Namespace RenleTro.RFID.ThingMagic
             ' Any exception, including no connector having been set, ends in False rather than
             ' being thrown.
             Try
-                Dim Result As Boolean = mRxPayloadEvent.Event.Reset()
+                mRxPayloadEvent.Event.Reset()
                 Dim FrameBytes() As Byte
                 Dim CmdFrame As New MercuryCmdFrame(Frame)
-                DOT(NameOf(TxCommand), CmdFrame)
+                DebugPrintFrame(NameOf(TxCommand), CmdFrame)
                 FrameBytes = CmdFrame.GetFrameBytes
                 Return mStreamInterface.Send(FrameBytes, FrameBytes.Length)
 
@@ -561,13 +560,13 @@ Namespace RenleTro.RFID.ThingMagic
                 ' buffer is too short or holds only part of a frame. That part is kept in mRx.
                 Dim Frame As MercuryFrame = MercuryFrame.TryParse(NewData, True)
                 If Frame Is Nothing Then Exit While
-                DOT(NameOf(DataRxCallback), Frame)
+                DebugPrintFrame(NameOf(DataRxCallback), Frame)
                 mRxQ.Enqueue(Frame)
             End While
             mRx = NewData
         End Sub
 
-        Private Shared Sub DOT(ByVal Key As String, ByVal Frame As MercuryFrame)
+        Private Shared Sub DebugPrintFrame(ByVal Key As String, ByVal Frame As MercuryFrame)
         End Sub
 
         Private disposedValue As Boolean ' To detect redundant calls
@@ -597,7 +596,7 @@ Namespace RenleTro.RFID.ThingMagic
 
             Public Sub [Set](ByVal RxFrame As MercuryFrame)
                 Me.RxFrame = RxFrame
-                Dim Result As Boolean = [Event].Set()
+                [Event].Set()
             End Sub
         End Class
     End Class

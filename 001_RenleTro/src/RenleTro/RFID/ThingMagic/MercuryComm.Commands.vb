@@ -35,7 +35,7 @@ Partial Public Class MercuryComm
         Dim Bw As New Utility.ByteWriter(True)
         Bw.Write(StartAddress)
         Bw.Write(CByte(Sector))
-        Bw.Write(CByte(NumWords))
+        Bw.Write(NumWords)
         FlashReadCmd.SetData(Bw.Data)
         If TxCmdRxRsp(FlashReadCmd, FlashReadRsp) Then
             If FlashReadRsp.Data IsNot Nothing Then
@@ -124,7 +124,7 @@ Partial Public Class MercuryComm
             If StatusOk Then 'Must be done after status is read, but before any other cmd is executed
                 ' The acknowledgement arrives at the old rate. Switching the host earlier would
                 ' garble it, and switching later would garble the next command.
-                mMe.SetBaudRate(BaudRate)
+                mProtocol.SetBaudRate(BaudRate)
             End If
         End If
 
@@ -347,7 +347,7 @@ Partial Public Class MercuryComm
                     ' The three frequency bytes are consumed only to keep the reader aligned.
                     If CUShort(Flags) And MetaDataFlags.FrequencyID Then
                         'Frequency ID ??
-                        Dim dummy = Rd.ReadBytes(3)
+                        Rd.ReadBytes(3)
                     End If
                     If CUShort(Flags) And MetaDataFlags.TimeStamp Then
                         EPCTagData.TimeStamp = Rd.ReadUInt32()
@@ -367,7 +367,7 @@ Partial Public Class MercuryComm
                         EPCTagData.TagData = Rd.ReadUInt16Array(tWordCount)
                     End If
                     If CUShort(Flags) And MetaDataFlags.GPIOStatus Then
-                        Dim dummy = Rd.ReadByte()
+                        Rd.ReadByte()
                     End If
                     'Remaining bytes are the EPC Data ... 
                     Dim ByteCount As Integer = Rd.BytesRemaining - 2
@@ -646,10 +646,10 @@ Partial Public Class MercuryComm
                 ' a skipped byte, and a byte that caps how many records are decoded.
                 If RxRsp.Data.Length >= 4 Then
                     Rd = New Utility.ByteReader(RxRsp.Data)
-                    Dim ReadIndex As UInt16 = Rd.ReadUInt16()
+                    Rd.ReadUInt16()
                     Rd.ReadByte()
-                    Dim tMetaDataFlags = Rd.ReadByte()
-                    If (tMetaDataFlags >= 1) Then
+                    Dim TagCount As Byte = Rd.ReadByte()
+                    If (TagCount >= 1) Then
                         ' The loop stops at the end of the data or at the cap, whichever comes
                         ' first.
                         While (Not Rd.EndOfData)
@@ -708,7 +708,7 @@ Partial Public Class MercuryComm
                             tag.EPCCRC = Rd.ReadUInt16
 
                             TagList.Add(tag)
-                            If TagList.Count >= tMetaDataFlags Then
+                            If TagList.Count >= TagCount Then
                                 Exit While
                             End If
                         End While
@@ -1059,7 +1059,7 @@ Partial Public Class MercuryComm
         Dim RxRsp As MercuryRspFrame = Nothing
         Dim Bw As New Utility.ByteWriter(True)
         Bw.Write(CByte(Output))
-        Bw.Write(CBool(Value))
+        Bw.Write(Value)
         Cmd.SetData(Bw.Data)
         If TxCmdRxRsp(Cmd, RxRsp) Then
             StatusOk = (RxRsp.Status = StatusCode.Successful)
@@ -1155,7 +1155,7 @@ Partial Public Class MercuryComm
         'then a byte of which readConfiguration to change
         Bw.Write(CByte(&H0))
         Bw.Write(CByte(ConfigCode))
-        Bw.Write(CByte(Value))
+        Bw.Write(Value)
         Cmd.SetData(Bw.Data)
         If TxCmdRxRsp(Cmd, RxRsp) Then
             StatusOk = (RxRsp.Status = StatusCode.Successful)
@@ -1203,7 +1203,7 @@ Partial Public Class MercuryComm
         Dim Bw As New Utility.ByteWriter(True)
         'Reserved Should be about 0x5 (ARGOS) not 0x1(Defaults to IMPINJ_XR500)
         Bw.Write(CByte(&H5))
-        Bw.Write(CByte(Flags))
+        Bw.Write(Flags)
         Cmd.SetData(Bw.Data)
         If TxCmdRxRsp(Cmd, RxRsp) Then
             ' Data gets the raw reply whenever a frame arrives, even one with an error status.
@@ -1269,7 +1269,7 @@ Partial Public Class MercuryComm
                     Dim respVal As Byte = Br.ReadByte()
                     TxPower_cdBm = Br.ReadUInt16
                     If respVal = &H1 Then
-                        Dim MinTxPow As UInt16 = Br.ReadUInt16()
+                        Br.ReadUInt16()
                         Br.ReadUInt16()
                     End If
                 End If
@@ -1298,7 +1298,7 @@ Partial Public Class MercuryComm
                 Dim respVal As Byte = Br.ReadByte()
                 TxPower_cdBm = Br.ReadUInt16
                 If respVal = &H1 Then
-                    Dim MinTxPow As UInt16 = Br.ReadUInt16()
+                    Br.ReadUInt16()
                     Br.ReadUInt16()
                 End If
             End If
@@ -1369,7 +1369,7 @@ Partial Public Class MercuryComm
                 RxRsp.Data.Length = 5 Then
                 Dim rdr As New Utility.ByteReader(RxRsp.Data)
                 ' The option byte is skipped. Only a 5-byte reply is decoded.
-                Dim respOptionByte As Byte = rdr.ReadByte()
+                rdr.ReadByte()
                 RegulatoryHopTime_ms = rdr.ReadUInt32()
             End If
             StatusOk = (RxRsp.Status = StatusCode.Successful)

@@ -26,7 +26,7 @@ Partial Public Class MercuryComm
     End Sub
 
     Private Function InitializeConnection() As Boolean
-        If mMe.IsConnected Then
+        If mProtocol.IsConnected Then
             System.Threading.Thread.Sleep(100)
             mConnectionStatus = GetCurrentProgram(mCurrentRunningProgram)
             If mConnectionStatus Then
@@ -41,20 +41,20 @@ Partial Public Class MercuryComm
                         ' ends switch together.
                         SetBaudRate(9600)
                     End If
-                    Dim BootloaderStarted As Boolean = StartBootloader()
+                    StartBootloader()
                 End If
                 GetBootLoaderVersion()
                 BootFirmware()
                 If RestoreBaudRate Then
-                    Dim BaudRateRestored As Boolean = SetBaudRate(mBaudRate)
+                    SetBaudRate(mBaudRate)
                 End If
                 ' Neither result is checked. On failure the region list is empty and the serial
                 ' number stays Nothing.
                 GetAvailableRegions(mAvailableRegions)
-                Dim SerialNumberRead As Boolean = GetSerialNumber(mReaderSerialNumber)
+                GetSerialNumber(mReaderSerialNumber)
             Else
                 ' A failed program query closes the link, so IsConnected stays False.
-                mMe.Disconnect()
+                mProtocol.Disconnect()
             End If
         Else
             mConnectionStatus = False
@@ -65,21 +65,21 @@ Partial Public Class MercuryComm
     Public Sub Connect(ByVal ByteStreamObject As Communications.ByteStreamIO)
         ' The stream's own rate is taken so the restore step returns to it.
         mBaudRate = ByteStreamObject.BaudRate
-        mMe.Connect(ByteStreamObject)
-        Dim Connected As Boolean = InitializeConnection()
+        mProtocol.Connect(ByteStreamObject)
+        InitializeConnection()
     End Sub
 
     Public Sub ConnectEthernet(ByVal IPAddress As String, ByVal Port As Integer)
-        mMe.ConnectEthernet(IPAddress, Port)
-        Dim Connected As Boolean = InitializeConnection()
+        mProtocol.ConnectEthernet(IPAddress, Port)
+        InitializeConnection()
     End Sub
 
     Public Sub Connect()
         If IsConnected Then
             Throw New InvalidOperationException("Reader is already connected.")
         End If
-        mMe.ConnectSerial(mPortName, mBaudRate, mParity, mDataBits, mStopBits, mHandShake)
-        Dim Connected As Boolean = InitializeConnection()
+        mProtocol.ConnectSerial(mPortName, mBaudRate, mParity, mDataBits, mStopBits, mHandShake)
+        InitializeConnection()
     End Sub
 
     Public Sub Connect(ByVal PortName As String)
@@ -105,9 +105,9 @@ Partial Public Class MercuryComm
 
     Public Sub Disconnect()
         Try
-            mMe.Disconnect()
+            mProtocol.Disconnect()
             ' Errors during close are swallowed, so Disconnect never throws.
-            mMe.Dispose()
+            mProtocol.Dispose()
         Catch ex As Exception
         End Try
     End Sub
@@ -119,7 +119,7 @@ Partial Public Class MercuryComm
                                   Optional ByVal RspTimeOut_ms As Integer = DefaultResponseTimeout_ms) As Boolean
         ' Calling while not connected throws. Transport failures after this point are logged and
         ' return False.
-        If Not mMe.IsConnected Then
+        If Not mProtocol.IsConnected Then
             Throw New InvalidOperationException("Reader is not connected.")
         End If
         Dim StatusOk As Boolean = False
@@ -135,13 +135,13 @@ Partial Public Class MercuryComm
     End Function
 
     Protected Function TxCmd(ByVal Cmd As MercuryCmdFrame) As Boolean
-        If Not mMe.IsConnected Then
+        If Not mProtocol.IsConnected Then
             Throw New InvalidOperationException("Reader is not connected.")
         End If
         Dim StatusOk As Boolean = False
         Try
-            DebugPrintMePayload("Tx", Cmd)
-            If mMe.TxCommand(Cmd) Then
+            DebugPrintPayload("Tx", Cmd)
+            If mProtocol.TxCommand(Cmd) Then
                 StatusOk = True
             Else
                 ' A failed send marks the connection lost, so IsConnected turns False.
@@ -155,7 +155,7 @@ Partial Public Class MercuryComm
     End Function
 
     Protected Function RxRsp(ByRef Rsp As MercuryRspFrame, ByVal TimeOut_ms As Integer) As Boolean
-        If Not mMe.IsConnected Then
+        If Not mProtocol.IsConnected Then
             Throw New InvalidOperationException("Reader is not connected.")
         End If
         Dim StatusOk As Boolean = False
@@ -163,12 +163,12 @@ Partial Public Class MercuryComm
         mLastStatus = StatusCode.None
         Rsp = Nothing
         Try
-            Rsp = MercuryRspFrame.TryCreate(mMe.RxResponse(TimeOut_ms))
+            Rsp = MercuryRspFrame.TryCreate(mProtocol.RxResponse(TimeOut_ms))
             If Rsp IsNot Nothing Then
                 ' Any parsed frame counts as a live connection, even one with an error status.
                 ' True here means only that a frame arrived.
                 mConnectionStatus = True
-                DebugPrintMePayload("Rx", Rsp)
+                DebugPrintPayload("Rx", Rsp)
                 StatusOk = True
                 mLastStatus = CType(Rsp.Status, StatusCode)
             Else
@@ -183,7 +183,7 @@ Partial Public Class MercuryComm
         Return StatusOk
     End Function
 
-    Protected Shared Sub DebugPrintMePayload(ByVal Label As String, ByVal Frame As MercuryFrame)
+    Protected Shared Sub DebugPrintPayload(ByVal Label As String, ByVal Frame As MercuryFrame)
     End Sub
 
 #End Region

@@ -7,7 +7,7 @@ Partial Public Class MercuryComm
     ''' This is created with the instance and every command frame goes through it. Disconnect and
     ''' Dispose both release it.
     ''' </summary>
-    Protected mMe As New MercuryProtocol
+    Protected mProtocol As New MercuryProtocol
     Protected mPortName As String       'i.e. "COM2"
     Protected mBaudRate As Integer      'i.e. 115200 only used for Snapper builds
     Protected mParity As System.IO.Ports.Parity                      'None
@@ -205,7 +205,7 @@ Partial Public Class MercuryComm
         Get
             ' All three must hold. A failed send or a missing reply clears mConnectionStatus, so
             ' this turns False even while the transport stays open.
-            Return (Not mMe Is Nothing AndAlso mMe.IsConnected AndAlso mConnectionStatus)
+            Return (Not mProtocol Is Nothing AndAlso mProtocol.IsConnected AndAlso mConnectionStatus)
         End Get
     End Property
 

@@ -38,7 +38,7 @@ Partial Public Class MercuryComm
             If disposing Then
                 ' Only the managed protocol object is released, and only on the application-code
                 ' path, because from the finalizer it may already have been collected.
-                If Not mMe Is Nothing Then mMe.Dispose()
+                If Not mProtocol Is Nothing Then mProtocol.Dispose()
             End If
         End If
         ' This is set outside the disposing check, so a finalizer-path call also marks the object
@@ -66,7 +66,7 @@ Partial Public Class MercuryComm
     ''' TxCmdRxRsp waits this long for a reply when a command passes no timeout of its own.
     ''' </summary>
     Private Const DefaultResponseTimeout_ms As Integer = 2500
-    Public Const FTDIUSB_PID As UInteger = 67348009UI
+    Public Const FTDIUSB_PID As UInteger = &H403A629UI
 
 End Class
 
