@@ -45,10 +45,9 @@ Public Class Form1
 	''' </summary>
 	Private Sub ForceBootloader()
 
-		Dim success As Boolean
 		Try
 			If Not ReaderSingleton Is Nothing Then
-				success = ReaderSingleton.StartBootloader
+				ReaderSingleton.StartBootloader()
 				ReaderSingleton.Disconnect()
 			End If
 		Catch ex As Exception
@@ -105,7 +104,7 @@ Public Class Form1
 
 			' Each setting runs only if every earlier one succeeded, and the first failure skips
 			' the rest.
-			If success Then success = ReaderSingleton.SetCurrentTagProtocol(5)				'iso18000-6c
+			If success Then success = ReaderSingleton.SetCurrentTagProtocol(ApplicationProtocol.Gen2)				'iso18000-6c
 			If success Then success = ReaderSingleton.SetCurrentRegion(RegionCodes.NorthAmerica)
 			' Power is given in hundredths of a dBm, so 1500 is 15.00 dBm.
 			If success Then success = ReaderSingleton.SetReadTxPower(1500)					'15dBm
@@ -161,7 +160,7 @@ Public Class Form1
 			For Each info As FTDI.DeviceInfo In deviceList
 				' Only FTDI devices with this ID are listed. Each match becomes the selection, so
 				' the last one wins.
-				If info.ID = &H403A629UI Then
+				If info.ID = MercuryComm.FTDIUSB_PID Then
 					PortComboBox.SelectedIndex = PortComboBox.Items.Add(info.SerialNumber)
 				End If
 			Next

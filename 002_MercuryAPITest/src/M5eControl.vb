@@ -180,7 +180,7 @@ Public Class M5eControl
 
     Public ReadOnly Property IsConnected() As Boolean
         Get
-            Return If((mMercuryComm Is Nothing) OrElse (mMercuryComm.IsConnected = False), False, True)
+            Return mMercuryComm IsNot Nothing AndAlso mMercuryComm.IsConnected
         End Get
     End Property
 
@@ -210,7 +210,7 @@ Public Class M5eControl
                 mTxPowerChanged_TF = True
             End If
 
-            mTxPower_dBm = CDbl(Value)
+            mTxPower_dBm = Value
         End Set
     End Property
 
@@ -460,7 +460,6 @@ Public Class M5eControl
 #Region " Controller Main Thread "
 
     Protected Overrides Sub ThreadMain()
-        Dim MaxTries As Integer = 0
         ' The order of the handles must match the Select Case indexes in ThreadMain.
         Dim WaitHandles(5) As WaitHandle
         WaitHandles(0) = MyBase.ShutdownEvent
@@ -509,7 +508,6 @@ Public Class M5eControl
                                 'Do nothing
 
                             Case 2 'Write Tag Event
-                                Dim TagWritten() As UInt16 = Nothing
                                 Dim ErrMsg As String = Nothing
 
                                 If (WriteTag(mEPCMemToWrite, ErrMsg)) Then
@@ -539,7 +537,7 @@ Public Class M5eControl
                                 ' Power is sent only after TxPower changed. The flag is cleared
                                 ' even if the update failed.
                                 If (mTxPowerChanged_TF) Then
-                                    Dim Succeeded As Boolean = UpdateTxPower()
+                                    UpdateTxPower()
                                     mTxPowerChanged_TF = False
                                 End If
 
@@ -601,7 +599,7 @@ Public Class M5eControl
                 End If
                 RaiseEvent FlashingFWStatus(0, "Starting Serial Bootloader...")
                 System.Threading.Thread.Sleep(200)
-                mMercuryComm.SetBaudRate(&H38400)
+                mMercuryComm.SetBaudRate(BaudRates.Baud230400)
                 System.Threading.Thread.Sleep(200)
                 mMercuryComm.StartBootloader()
                 RaiseEvent FlashingFWStatus(0, "Erasing old Firmware...")
@@ -790,7 +788,7 @@ Public Class M5eControl
 
         If (mMercuryComm.IsConnected = True) Then
             ' Each setup step runs only if every earlier one succeeded.
-            ModuleOK = mMercuryComm.SetCurrentTagProtocol(5)
+            ModuleOK = mMercuryComm.SetCurrentTagProtocol(ApplicationProtocol.Gen2)
 
             Dim HwVersion As UInt32 = mMercuryComm.ReaderInfo.HardwareVersion
 
@@ -964,9 +962,7 @@ Public Class M5eControl
                 Succeeded = mMercuryComm.GetTagsInBuffer(MetaDataFlags.RSSI, TagsFound)
             End If
 
-            If (Succeeded) Then
-            Else
-
+            If Not Succeeded Then
                 If (mMercuryComm.LastStatusCode <> MercuryComm.StatusCode.Successful) Then
                     RaiseEvent StatusChange(Me, CtrlState.Faulted)
                 End If
@@ -986,9 +982,6 @@ Public Class M5eControl
     Private Sub ReadTagGen2(ByVal DataLength As Byte, Optional ByVal Timeout_ms As UInt16 = 500)
         Dim TagsRead As New List(Of C1G2.RFIDTag)
         Dim TagDataFound As Byte
-
-        Dim MatchCriteria As SelectFilter =
-            New SelectFilter(SelectContents.ByTIDMemoryBank, True, False, 4, 24, New Byte() {&H20, &H1, &HB0})
 
         Dim TagsFound As New List(Of C1G2.RFIDTag)
         Dim BytesRead As Integer = 0
@@ -1020,9 +1013,7 @@ Public Class M5eControl
                 Loop While (tempCount > 0)
             End If
 
-            If (Succeeded) Then
-            Else
-
+            If Not Succeeded Then
                 If (mMercuryComm.LastStatusCode <> MercuryComm.StatusCode.Successful) Then
                     RaiseEvent StatusChange(Me, CtrlState.Faulted)
                 End If
@@ -1049,7 +1040,7 @@ Public Class M5eControl
             TagWritten = New UInt16(TagDataToWriteValue.Length) {}
             ErrMsg = Nothing
 
-            Dim result As Boolean = mMercuryComm.ClearTagBuffer
+            mMercuryComm.ClearTagBuffer()
 
             Succeeded = mMercuryComm.ReadTagMultiple(500, TagDataFound)
 
@@ -1272,7 +1263,6 @@ Public Class M5eControl
     ''' tags are skipped.
     ''' </summary>
     Private Sub MassTagClearPoll()
-        Dim TagData() As UInt16 = Nothing
         Const MemAdr As UInt32 = 0
         Const DataLen As Byte = 6
         Dim TagDataFound As Byte
@@ -1311,9 +1301,7 @@ Public Class M5eControl
                 Loop While (counter > 0)
             End If
 
-            If (Succeeded) Then
-            Else
-
+            If Not Succeeded Then
                 If (mMercuryComm.LastStatusCode <> MercuryComm.StatusCode.Successful) Then
                     RaiseEvent StatusChange(Me, CtrlState.Faulted)
                 End If
@@ -1483,13 +1471,13 @@ Public Class M5eControl
     Public Shared Function DetectUSBReader(ByRef SerialNumber As String) As Boolean
         Dim Info As FTDI.DeviceInfo = Nothing
 
-        FTDIUSBPort.FindByID(&H403A629UI, Info)
+        FTDIUSBPort.FindByID(MercuryComm.FTDIUSB_PID, Info)
 
         If Info IsNot Nothing Then
             SerialNumber = Info.SerialNumber
         End If
 
-        Return If(Info Is Nothing, False, True)
+        Return Info IsNot Nothing
     End Function
     ''' <summary>
     ''' The port is opened and closed again. Any exception counts as not detected.

@@ -12,7 +12,7 @@ Public Class frmFlashFirmware
     ''' Compared against FTDI DeviceInfo.ID; a device matching either constant is treated as a
     ''' reader.
     ''' </summary>
-    Public Const GEMINI_UHF_PID As UInt32 = &H403A629UI
+    Public Const GEMINI_UHF_PID As UInt32 = MercuryComm.FTDIUSB_PID
     Public Const M6e_DevKit_PID As UInt32 = &H403A62AUI
 
     Dim WithEvents mRdrMgr As New M5eControl
@@ -196,23 +196,23 @@ Public Class frmFlashFirmware
         End Try
     End Sub
 
-    Private Sub mRdrMgr_FlashingFWStatus(ByVal secs As Integer, ByVal msg As String) Handles mRdrMgr.FlashingFWStatus
+    Private Sub mRdrMgr_FlashingFWStatus(ByVal PercentDone As Integer, ByVal msg As String) Handles mRdrMgr.FlashingFWStatus
         If Me.InvokeRequired Then
-            Me.BeginInvoke(New M5eControl.FlashingFWStatuseDelegate(AddressOf mRdrMgr_FlashingFWStatus), secs, msg)
+            Me.BeginInvoke(New M5eControl.FlashingFWStatuseDelegate(AddressOf mRdrMgr_FlashingFWStatus), PercentDone, msg)
             Exit Sub
         End If
 
-        StatusLabel.Text = String.Format(My.Resources.Secs0Colon1, secs, msg)
+        StatusLabel.Text = String.Format(My.Resources.Secs0Colon1, PercentDone, msg)
     End Sub
 
     Private Sub mRdrMgr_ReaderChipIdChange(ByVal sender As M5eControl, ByVal newId As UInt32) Handles mRdrMgr.ReaderChipIdChange
 
     End Sub
 
-    Private Sub mRdrMgr_ReaderInformationChange(ByVal sender As M5eControl, ByVal RdrInfo As RenleTro.RFID.ThingMagic.ReaderInformation, ByVal ErrorMessage As String) Handles mRdrMgr.ReaderInformationChange
+    Private Sub mRdrMgr_ReaderInformationChange(ByVal sender As M5eControl, ByVal RdrInfo As RenleTro.RFID.ThingMagic.ReaderInformation, ByVal ReaderSerialNumber As String) Handles mRdrMgr.ReaderInformationChange
         Try
             If Me.InvokeRequired Then
-                Me.BeginInvoke(New M5eControl.ReaderInformationChangeDelegate(AddressOf mRdrMgr_ReaderInformationChange), sender, RdrInfo, ErrorMessage)
+                Me.BeginInvoke(New M5eControl.ReaderInformationChangeDelegate(AddressOf mRdrMgr_ReaderInformationChange), sender, RdrInfo, ReaderSerialNumber)
                 Exit Sub
             End If
 

@@ -17,7 +17,7 @@ Partial Public Class frmInitialize
     ''' <summary>
     ''' Compared with FTDI.DeviceInfo.ID to recognise readers among the attached USB devices.
     ''' </summary>
-    Public Const GEMINI_UHF_PID As UInteger = &H403A629UI
+    Public Const GEMINI_UHF_PID As UInteger = MercuryComm.FTDIUSB_PID
     Public Const M6e_DevKit_PID As UInteger = &H403A62AUI
 
     Public Sub New()
@@ -94,7 +94,7 @@ Partial Public Class frmInitialize
 
     End Sub
 
-    Private Sub Form1_FormClosing(sender As System.Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub frmInitialize_FormClosing(sender As System.Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         My.Settings.AutoIncrement = AutoIncrementCheckBox.Checked
         ' Inverse of the load conversion: 18 dBm is stored as 1800.
         My.Settings.TXPower = Convert.ToUInt16(TxPowerInput.Value * 100)
@@ -113,7 +113,7 @@ Partial Public Class frmInitialize
         PortComboBox.Items.Clear()
         Array.Sort(portNames)
         For Each port As String In portNames
-            Dim index As Integer = PortComboBox.Items.Add(port)
+            PortComboBox.Items.Add(port)
         Next
 
         Dim devs As List(Of FTDI.DeviceInfo) = Nothing
@@ -144,7 +144,7 @@ Partial Public Class frmInitialize
 
             'Determine if mRdrMgr.Start() using ComPort (long) or SN (short)
             If -1 = PortComboBox.SelectedIndex Then
-                Dim result2 As DialogResult = MessageBox.Show("Internal Error: Using first detected reader. Possibly nothing connected.", "No Reader Found", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show("Internal Error: Using first detected reader. Possibly nothing connected.", "No Reader Found", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             Else
                 ' Text ending in "COM" plus digits is treated as a port name; anything else is
@@ -383,16 +383,16 @@ Partial Public Class frmInitialize
     End Sub
 
     Private Sub btnIncrement_Click(sender As System.Object, e As System.EventArgs) Handles IncrementButton.Click
-        Dim mIncrementing As String = TagIdTextBox.Text.Replace("-", "")
+        Dim Incrementing As String = TagIdTextBox.Text.Replace("-", "")
 
-        If (mIncrementing.Length = 0) Then
+        If (Incrementing.Length = 0) Then
             ' An empty box starts from this fixed seed, which is incremented before it is shown.
-            mIncrementing = "000AE61AC0000000000021"
+            Incrementing = "000AE61AC0000000000021"
         End If
 
-        TagIdTextBox.Text = AddOneAndReturnArray(mIncrementing, 0)
+        TagIdTextBox.Text = AddOneAndReturnArray(Incrementing, 0)
 
-        ' The tag ID is saved here on every increment, not in Form1_FormClosing.
+        ' The tag ID is saved here on every increment, not in frmInitialize_FormClosing.
         My.Settings.LastTagID = TagIdTextBox.Text
     End Sub
 
@@ -429,7 +429,7 @@ Partial Public Class frmInitialize
     End Sub
 
     Private Sub cbAutoIncrement_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles AutoIncrementCheckBox.CheckedChanged
-        ' Saved immediately, and again in Form1_FormClosing.
+        ' Saved immediately, and again in frmInitialize_FormClosing.
         My.Settings.AutoIncrement = AutoIncrementCheckBox.Checked
     End Sub
 
@@ -489,13 +489,13 @@ Partial Public Class frmInitialize
 
     Private Sub btnRescan_Click(sender As System.Object, e As System.EventArgs) Handles RescanButton.Click
         Dim status As FTDI.StatusCode = FTDI.StatusCode.GEN_UNKNOWN_ERROR
-        Dim result As Boolean = FTDIUSBPort.Rescan(status)
+        FTDIUSBPort.Rescan(status)
         ReaderStatus.Text = "Rescan:" & status.ToString
     End Sub
 
     Private Sub btnReload_Click(sender As System.Object, e As System.EventArgs) Handles ReloadButton.Click
         Dim status As FTDI.StatusCode = FTDI.StatusCode.GEN_UNKNOWN_ERROR
-        Dim result As Boolean = FTDIUSBPort.Reload(GEMINI_UHF_PID, status)
+        FTDIUSBPort.Reload(GEMINI_UHF_PID, status)
         ReaderStatus.Text = "Reload:" & status.ToString
     End Sub
 
@@ -533,7 +533,7 @@ Partial Public Class frmInitialize
         TagIdTextBox.Text = TagId
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles ReadTagButton.Click
+    Private Sub btnReadTag_Click(sender As Object, e As EventArgs) Handles ReadTagButton.Click
         If (mRdrMgr.IsIdle) Then
             mRdrMgr.StartReadTag(-1)
         Else

@@ -12,8 +12,8 @@ Public Class frmMassTagClear
     ''' FindGemini and PopulateCOMPorts treat any FTDI device whose ID equals either of these two
     ''' values as a reader.
     ''' </summary>
-    Public Const GEMINI_UHF_PID As UInt32 = &H403A629
-    Public Const M6e_DevKit_PID As UInt32 = &H403A629 + 1
+    Public Const GEMINI_UHF_PID As UInt32 = MercuryComm.FTDIUSB_PID
+    Public Const M6e_DevKit_PID As UInt32 = &H403A62AUI
 
     Private mIsConnected As Boolean = False
     ''' <summary>
@@ -101,7 +101,7 @@ Public Class frmMassTagClear
         PortComboBox.Items.Clear()
         Array.Sort(ports)
         For Each port As String In ports
-            Dim dummy As Integer = PortComboBox.Items.Add(port)
+            PortComboBox.Items.Add(port)
         Next
 
         Dim ftdiList As List(Of FTDI.FTDI.DeviceInfo) = Nothing
@@ -132,7 +132,7 @@ Public Class frmMassTagClear
             End If
         Else
             If PortComboBox.SelectedIndex = -1 Then
-                Dim l As DialogResult = MessageBox.Show("Please select a COM Port", "Interface not found", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show("Please select a COM Port", "Interface not found", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return
             Else
                 ' Any entry containing "COM" (case-sensitive) is used as a port name. Every other
@@ -249,12 +249,12 @@ Public Class frmMassTagClear
         ChipIdLabel.Text = aChipId.ToString("X4")
     End Sub
 
-    Private Sub mRdrMgr_ReaderInformationChange(ByVal sender As M5eControl, ByVal aRdrInfo As ReaderInformation, ByVal aCurrentBaudRate As String) Handles mRdrMgr.ReaderInformationChange
+    Private Sub mRdrMgr_ReaderInformationChange(ByVal sender As M5eControl, ByVal aRdrInfo As ReaderInformation, ByVal aSerialNumber As String) Handles mRdrMgr.ReaderInformationChange
         Try
-            If InvokeRequired Then BeginInvoke(New M5eControl.ReaderInformationChangeDelegate(AddressOf Me.mRdrMgr_ReaderInformationChange), sender, aRdrInfo, aCurrentBaudRate) : Return
+            If InvokeRequired Then BeginInvoke(New M5eControl.ReaderInformationChangeDelegate(AddressOf Me.mRdrMgr_ReaderInformationChange), sender, aRdrInfo, aSerialNumber) : Return
 
             FirmwareVersionLabel.Text = aRdrInfo.ApplicationFWVersionString
-            ReaderSerialLabel.Text = aCurrentBaudRate
+            ReaderSerialLabel.Text = aSerialNumber
             ' The reader's limits replace the designer's 10 to 23 range. NumericUpDown clamps the
             ' current value to the new range, and any change raises ValueChanged, which sends the
             ' clamped power to the reader.
@@ -316,7 +316,7 @@ Public Class frmMassTagClear
             mRdrMgr.StartMassTagClear(UniqueEpcCheckBox.Checked)
             MassClearButton.Text = "Stop Mass Clear"
         Else
-            Dim isStopped As Boolean = mRdrMgr.StopMassTagClearWithWait(1000)
+            mRdrMgr.StopMassTagClearWithWait(1000)
             MassClearButton.Text = "Mass Clear"
         End If
     End Sub
@@ -330,9 +330,6 @@ Public Class frmMassTagClear
     Private Sub nudTXPower_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TxPowerUpDown.ValueChanged
         ' TxPower is given whole dBm, not the hundredths used in settings.
         mRdrMgr.TxPower = TxPowerUpDown.Value
-    End Sub
-
-    Private Sub rbQTMode_CheckedChanged(sender As Object, e As EventArgs)
     End Sub
 
     Private Sub lblChipId_Click(sender As Object, e As EventArgs) Handles ChipIdLabel.Click

@@ -103,7 +103,7 @@ Public Class frmSearch
         'later
         RemoveHandler mControl.RFIDTagsRead, AddressOf OnTagsRead
         RemoveHandler mControl.ConnectionStatusChanged, AddressOf OnControlConnectionStatusChange
-        Dim shutdownOK As Boolean = mControl.ShutdownWithWait(-1)
+        mControl.ShutdownWithWait(-1)
         mControl = Nothing
     End Sub
 
@@ -132,8 +132,7 @@ Public Class frmSearch
             Dim selected As Boolean = False
 
             For Each tag As RFIDTag In tags
-                Dim row As Integer = 0
-                row = TagList.Rows.Add(tag.FullEPCHexString, tag.RSSI.ToString())
+                Dim row As Integer = TagList.Rows.Add(tag.FullEPCHexString, tag.RSSI.ToString())
 
                 If tag.FullEPCHexString = mSelectedTag Then
                     TagList.Rows(row).Selected = True
