@@ -135,16 +135,11 @@ Namespace RenleTro.RFID.ThingMagic
         End Property
         Public Function GetDataForFrame() As Byte()
             Dim MsgWrt As New ByteWriter
-            ' The stored options already carry both flag bits, so they are masked off first.
-            Dim OptionByte As Byte = CByte(CUInt(SelectOptions) And 63)
-            If SelectInvert Then OptionByte += 128
-            If SelectExtendedData Then OptionByte += 64
             ' Masking with 31 drops the invert and extended-data bits, so the case matches on the
             ' contents type alone.
             Select Case CUInt(SelectOptions) And 31
                 Case SEL_CONTENTS_EPC, SEL_CONTENTS_TAG, SEL_CONTENTS_USER, SEL_CONTENTS_RESERVE, SelectContents.ByTIDMemoryBank, SelectContents.ByEPCMemoryBank
-                    If (CUInt(SelectOptions) And 31) = SEL_CONTENTS_EPC Then
-                    Else
+                    If (CUInt(SelectOptions) And 31) <> SEL_CONTENTS_EPC Then
                         ' Every type except EPC writes the 4-byte address first.
                         MsgWrt.Write(SelectAddress)
                     End If
@@ -438,12 +433,12 @@ Namespace RenleTro.RFID.ThingMagic
     Public Class MercuryRspFrame
         Inherits MercuryFrame
 
-        Public Sub New(ByVal Address As Byte, ByVal Status As UInt16)
-            MyBase.New(Address, Status)
+        Public Sub New(ByVal CmdCode As Byte, ByVal Status As UInt16)
+            MyBase.New(CmdCode, Status)
         End Sub
 
-        Public Sub New(ByVal Address As Byte, ByVal Status As UInt16, ByVal Data() As Byte)
-            MyBase.New(Address, Status, Data)
+        Public Sub New(ByVal CmdCode As Byte, ByVal Status As UInt16, ByVal Data() As Byte)
+            MyBase.New(CmdCode, Status, Data)
         End Sub
 
         Public Sub New(ByVal Frame As MercuryFrame)

@@ -312,10 +312,10 @@ Partial Public Class MercuryComm
         Dim RxRsp As MercuryRspFrame = Nothing
         Dim Rd As Utility.ByteReader
         Dim bw As Utility.ByteWriter
-        Dim tMetaData As Byte = 0
+        Dim OptionByte As Byte = 0
         bw = New Utility.ByteWriter(True)
         bw.Write(Timeout_ms)
-        bw.Write(tMetaData)
+        bw.Write(OptionByte)
         bw.Write(CUShort(Flags))
         Cmd.SetData(bw.Data)
         ' The host waits 200 ms past the module's own timeout so the module's reply can still
@@ -325,9 +325,9 @@ Partial Public Class MercuryComm
             If RxRsp IsNot Nothing Then
                 If RxRsp.Status = StatusCode.Successful Then
                     Rd = New Utility.ByteReader(RxRsp.Data)
-                    tMetaData = Rd.ReadByte()
+                    OptionByte = Rd.ReadByte()
                     'Only if MetaData flags are enabled and needed... set them...
-                    If CByte(tMetaData >> 5) And &H1 Then
+                    If (OptionByte >> 5) And &H1 Then
                         Flags = CType(Rd.ReadUInt16(), MetaDataFlags)
                     End If
                     ' The fields are read in a fixed order: read count, RSSI, antenna, frequency,
@@ -511,10 +511,6 @@ Partial Public Class MercuryComm
                 If RxRsp.Data.Length >= 1 Then
                     NumTagsRead = RxRsp.Data(0)
                     StatusOk = (RxRsp.Status = StatusCode.None OrElse RxRsp.Status = StatusCode.Successful)
-                ElseIf RxRsp.Status = StatusCode.None Then
-                    StatusOk = False
-                Else
-                    StatusOk = False
                 End If
             End If
         End If
@@ -932,7 +928,6 @@ Partial Public Class MercuryComm
 
         StatusOK = False
         Cmd = New MercuryCmdFrame(MsgOpCodes.SetMultiAntennaSearchConfigurations)
-        RxRsp = Nothing
 
         ' A Nothing or empty list returns False without sending anything.
         If LogicalAnts Is Nothing OrElse LogicalAnts.Count < 1 Then Return False
@@ -1216,7 +1211,7 @@ Partial Public Class MercuryComm
     Public Function GetSerialNumber(ByRef SerialNumber As String) As Boolean
         Dim StatusOk As Boolean = False
         Dim RxData() As Byte = Nothing
-        Dim RecordLen As Byte = &HFF
+        Dim RecordLen As Byte
         SerialNumber = Nothing
         ' The first reply byte is the record length and exactly that many bytes must follow,
         ' decoded as UTF-8. A length of 10 needs an 11-byte reply.
@@ -1226,8 +1221,6 @@ Partial Public Class MercuryComm
                 SerialNumber = Encoding.UTF8.GetString(Utility.ArrayEx.GetSubset(RxData, 1, RecordLen))
                 StatusOk = True
             End If
-        Else
-            StatusOk = False
         End If
         Return StatusOk
     End Function
