@@ -131,12 +131,12 @@ Public Class Form1
 			ReaderSingleton.BaudRate = rate
 			ReaderSingleton.Connect(PortComboBox.Text)
 		Else
-			Dim fftdi As New FTDIUSBConnection(PortComboBox.Text, _
+			Dim FTDIConn As New FTDIUSBConnection(PortComboBox.Text, _
 				rate, _
 				FTDI.Data_Bits.BITS_8, _
 				FTDI.Parity.NONE, _
 				FTDI.Stop_Bits.STOP_BITS_1)
-			ReaderSingleton.Connect(fftdi)
+			ReaderSingleton.Connect(FTDIConn)
 		End If
 
 		'store the success case

@@ -311,7 +311,7 @@ Public Class M5eControl
     Public ReadOnly Property Id() As String
         Get
             Dim Serial As String = Nothing
-            If (mMercuryComm Is Nothing) = False Then
+            If mMercuryComm IsNot Nothing Then
                 Serial = mMercuryComm.ReaderSerialNumber
             End If
 
@@ -590,7 +590,7 @@ Public Class M5eControl
                 Dim FWStrmReader As New ByteReader(CType(Evt.Data, System.IO.Stream))
                 Dim magicWord = FWStrmReader.ReadUInt64
                 Dim chipid = FWStrmReader.ReadUInt32
-                Dim filelength = FWStrmReader.ReadUInt32
+                FWStrmReader.ReadUInt32()
                 If magicWord <> &H544D2D535061696BUL Then
                     Return
                 End If
@@ -605,7 +605,7 @@ Public Class M5eControl
                 RaiseEvent FlashingFWStatus(0, "Erasing old Firmware...")
                 mMercuryComm.EraseFlashSector(&H8959121UI, FlashMemorySector.AppFirmware)
                 Dim Address As UInteger = 0
-                Dim ImageBuffer(239) As Byte
+                Dim ImageBuffer() As Byte
                 ' Taken after the header is read, so progress counts image bytes only.
                 Dim bytesremaining = FWStrmReader.BytesRemaining
                 RaiseEvent FlashingFWStatus(0, "Programming Firmware...")
@@ -951,14 +951,14 @@ Public Class M5eControl
 
         Dim TagsRead As New List(Of C1G2.RFIDTag)
         Dim TagsFound As New List(Of C1G2.RFIDTag)
-        Dim TagDataFound As Byte
+        Dim NumTagsRead As Byte
         Dim Succeeded As Boolean = False
 
         Try
-            Succeeded = mMercuryComm.ClearTagBuffer()
-            Succeeded = mMercuryComm.ReadTagMultiple(Timeout_ms, TagDataFound)
+            mMercuryComm.ClearTagBuffer()
+            Succeeded = mMercuryComm.ReadTagMultiple(Timeout_ms, NumTagsRead)
 
-            If ((Succeeded = True) AndAlso (TagDataFound > 0)) Then
+            If ((Succeeded = True) AndAlso (NumTagsRead > 0)) Then
                 Succeeded = mMercuryComm.GetTagsInBuffer(MetaDataFlags.RSSI, TagsFound)
             End If
 
@@ -981,15 +981,14 @@ Public Class M5eControl
 
     Private Sub ReadTagGen2(ByVal DataLength As Byte, Optional ByVal Timeout_ms As UInt16 = 500)
         Dim TagsRead As New List(Of C1G2.RFIDTag)
-        Dim TagDataFound As Byte
+        Dim NumTagsRead As Byte
 
         Dim TagsFound As New List(Of C1G2.RFIDTag)
-        Dim BytesRead As Integer = 0
         Dim Succeeded As Boolean = False
 
         Static AntennaIndex As AntennaSelection = AntennaSelection.CONFIGURED_LIST
 
-        Dim tempCount As Integer = 0
+        Dim TagsInBuffer As Integer = 0
 
         ' Temperature is logged on every poll.
         If (mMercuryComm.GetCurrentTemperature(mTempDegreesC) = True) Then
@@ -997,20 +996,18 @@ Public Class M5eControl
         End If
 
         Try
-            Succeeded = mMercuryComm.ClearTagBuffer()
+            mMercuryComm.ClearTagBuffer()
 
-            Succeeded = mMercuryComm.ReadTagMultipleWithData(AntennaIndex, C1G2.MemoryBank.TIDMemory, 0, DataLength, Timeout_ms, TagDataFound)
+            Succeeded = mMercuryComm.ReadTagMultipleWithData(AntennaIndex, C1G2.MemoryBank.TIDMemory, 0, DataLength, Timeout_ms, NumTagsRead)
 
-            BytesRead += TagDataFound
-
-            If (BytesRead > 0) Then
+            If (NumTagsRead > 0) Then
                 'Pull the next available tag out of the buffers
 
                 Do
                     Succeeded = mMercuryComm.GetTagsInBuffer(MetaDataFlags.Data Or MetaDataFlags.AntennaId Or MetaDataFlags.RSSI, TagsFound)
-                    Succeeded = mMercuryComm.GetNumberTagsInBuffer(tempCount)
+                    Succeeded = mMercuryComm.GetNumberTagsInBuffer(TagsInBuffer)
                     TagsRead.AddRange(TagsFound)
-                Loop While (tempCount > 0)
+                Loop While (TagsInBuffer > 0)
             End If
 
             If Not Succeeded Then
@@ -1031,7 +1028,7 @@ Public Class M5eControl
     Private Function WriteTag(ByVal TagDataToWriteValue() As UInt16, ByRef TagWritten() As UInt16, ByRef ErrMsg As String) As Boolean
 
         Dim Succeeded As Boolean = False
-        Dim TagDataFound As Byte
+        Dim NumTagsRead As Byte
         Dim TagsFound As List(Of C1G2.RFIDTag)
 
         Try
@@ -1042,17 +1039,17 @@ Public Class M5eControl
 
             mMercuryComm.ClearTagBuffer()
 
-            Succeeded = mMercuryComm.ReadTagMultiple(500, TagDataFound)
+            Succeeded = mMercuryComm.ReadTagMultiple(500, NumTagsRead)
 
             If (Succeeded = False) Then
                 ErrMsg = "Reader Faulted"
                 Return False
 
-            ElseIf (TagDataFound = 0) Then
+            ElseIf (NumTagsRead = 0) Then
                 ErrMsg = "Could not find the tag to program."
                 Return False
 
-            ElseIf (TagDataFound > 1) Then
+            ElseIf (NumTagsRead > 1) Then
                 ErrMsg = "More than one tag is present.  Remove all but the tag to be programmed."
                 Return False
 
@@ -1109,24 +1106,24 @@ Public Class M5eControl
     Private Function WriteTag(ByVal TagData As EPCMemory, ByRef ErrMsg As String) As Boolean
 
         Dim Succeeded As Boolean = False
-        Dim TagDataFound As Byte
+        Dim NumTagsRead As Byte
 
         Try
             ErrMsg = Nothing
 
             mMercuryComm.ClearTagBuffer()
 
-            Succeeded = mMercuryComm.ReadTagMultiple(500, TagDataFound)
+            Succeeded = mMercuryComm.ReadTagMultiple(500, NumTagsRead)
 
             If (Succeeded = False) Then
                 ErrMsg = "Reader Faulted"
                 Return False
 
-            ElseIf (TagDataFound = 0) Then
+            ElseIf (NumTagsRead = 0) Then
                 ErrMsg = "Could not find the tag to program."
                 Return False
 
-            ElseIf (TagDataFound > 1) Then
+            ElseIf (NumTagsRead > 1) Then
                 ErrMsg = "More than one tag is present.  Remove all but the tag to be programmed."
                 Return False
 
@@ -1171,10 +1168,10 @@ Public Class M5eControl
 
     End Function
 
-    Private Function KillTag(ByVal TagKill As String, ByRef TagKilled() As UInt16, ByRef ErrMsg As String) As Boolean
+    Private Function KillTag(ByVal TagToKill As String, ByRef TagKilled() As UInt16, ByRef ErrMsg As String) As Boolean
 
         Dim Succeeded As Boolean = False
-        Dim TagDataFound As Byte
+        Dim NumTagsRead As Byte
 
         Try
             TagKilled = Nothing
@@ -1184,17 +1181,17 @@ Public Class M5eControl
 
             ' Kill, like write, needs exactly one tag in the field. The count from the read and
             ' the buffer list are both checked.
-            Succeeded = mMercuryComm.ReadTagMultiple(500, TagDataFound)
+            Succeeded = mMercuryComm.ReadTagMultiple(500, NumTagsRead)
 
             If (Succeeded = False) Then
                 ErrMsg = "Reader Faulted"
                 Return False
 
-            ElseIf (TagDataFound = 0) Then
+            ElseIf (NumTagsRead = 0) Then
                 ErrMsg = "Could not find the tag to program."
                 Return False
 
-            ElseIf (TagDataFound > 1) Then
+            ElseIf (NumTagsRead > 1) Then
                 ErrMsg = "More than one tag is present.  Remove all but the tag to be programmed."
                 Return False
 
@@ -1202,7 +1199,7 @@ Public Class M5eControl
                 'Make sure that the tag data collected is the tag to be killed. Also delete it from the buffer
                 Dim TagsFound As List(Of C1G2.RFIDTag) = Nothing
                 Dim FoundTag As C1G2.RFIDTag
-                Dim mtchCrit As SelectFilter = Nothing
+                Dim MatchCriteria As SelectFilter = Nothing
 
                 Succeeded = mMercuryComm.GetTagsInBuffer(MetaDataFlags.None, TagsFound)
 
@@ -1218,20 +1215,20 @@ Public Class M5eControl
                     Return False
                 Else
                     FoundTag = TagsFound(0)
-                    ' This is an exact, case-sensitive string compare, so TagKill must match
+                    ' This is an exact, case-sensitive string compare, so TagToKill must match
                     ' FullEPCHexString formatting.
-                    If (FoundTag.FullEPCHexString <> TagKill) Then
+                    If (FoundTag.FullEPCHexString <> TagToKill) Then
                         ErrMsg = "The Tag ID Read does not match the tag to be killed.  Aborting."
                         Return False
                     Else
                         ' The filter matches 112 bits of EPC bank from bit &H10, so the password
                         ' write and the kill reach only the tag just read.
-                        mtchCrit = New SelectFilter(SelectContents.ByEPCMemoryBank, False, False, &H10, 112, FoundTag.FullEPCBytes)
+                        MatchCriteria = New SelectFilter(SelectContents.ByEPCMemoryBank, False, False, &H10, 112, FoundTag.FullEPCBytes)
                         ' The kill password is written to the reserved bank first. The kill is
                         ' tried only if that write succeeded, and uses the same password.
-                        Succeeded = mMercuryComm.C1G2WriteMemoryBank(0, C1G2.MemoryBank.Reserved, 0, mtchCrit, KILL_PASSWORD_ARRAY, 500)
+                        Succeeded = mMercuryComm.C1G2WriteMemoryBank(0, C1G2.MemoryBank.Reserved, 0, MatchCriteria, KILL_PASSWORD_ARRAY, 500)
                         If (Succeeded = True) Then
-                            Succeeded = mMercuryComm.C1G2KillTag(KILL_PASSWORD, mtchCrit)
+                            Succeeded = mMercuryComm.C1G2KillTag(KILL_PASSWORD, MatchCriteria)
                             If (Succeeded = True) Then
                                 TagKilled = FoundTag.FullEPC
                                 Return True
@@ -1265,21 +1262,18 @@ Public Class M5eControl
     Private Sub MassTagClearPoll()
         Const MemAdr As UInt32 = 0
         Const DataLen As Byte = 6
-        Dim TagDataFound As Byte
+        Dim NumTagsRead As Byte
         Dim TagsRead As New List(Of C1G2.RFIDTag)
         Dim TagsFound As New List(Of C1G2.RFIDTag)
-        Dim BytesRead As Integer = 0
         Dim Succeeded As Boolean = False
-        Dim counter As Integer = 0
+        Dim TagsInBuffer As Integer = 0
 
         Try
-            Succeeded = mMercuryComm.ClearTagBuffer()
+            mMercuryComm.ClearTagBuffer()
 
             Succeeded = mMercuryComm.ReadTagMultipleWithData(ThingMagic.AntennaSelection.CONFIGURED_LIST,
-                                                            C1G2.MemoryBank.TIDMemory, MemAdr, DataLen, ThreadSleep, TagDataFound)
-            BytesRead += TagDataFound
-
-            If (BytesRead > 0) Then
+                                                            C1G2.MemoryBank.TIDMemory, MemAdr, DataLen, ThreadSleep, NumTagsRead)
+            If (NumTagsRead > 0) Then
                 'Pull the next available tag out of the buffers
 
                 Do
@@ -1296,9 +1290,9 @@ Public Class M5eControl
                         End If
                     Next
 
-                    Succeeded = mMercuryComm.GetNumberTagsInBuffer(counter)
+                    Succeeded = mMercuryComm.GetNumberTagsInBuffer(TagsInBuffer)
 
-                Loop While (counter > 0)
+                Loop While (TagsInBuffer > 0)
             End If
 
             If Not Succeeded Then
@@ -1315,7 +1309,7 @@ Public Class M5eControl
         RaiseEvent RFIDTagsRead(Me, TagsRead)
 
         'See if anything new was read via the mass clear and if so update the Mass Tag Manager
-        Dim TagDataStr As String = Nothing
+        Dim ErrMsg As String = Nothing
 
         For Each Tag As C1G2.RFIDTag In TagsRead
             If (mMassTagMgr.ContainsKey(Tag.TagDataHexString) = False) Then
@@ -1327,7 +1321,7 @@ Public Class M5eControl
                 Else
                     ReadTagRec.Status = TagRecord.TagStatus.Read
 
-                    If (WriteUniqueTag(ReadTagRec.RFIDTag.TagDataBytes, ReadTagRec.NewTag.FullEPC, TagDataStr)) Then
+                    If (WriteUniqueTag(ReadTagRec.RFIDTag.TagDataBytes, ReadTagRec.NewTag.FullEPC, ErrMsg)) Then
                         ReadTagRec.Status = TagRecord.TagStatus.WriteSuccess
 
                     Else
@@ -1351,7 +1345,7 @@ Public Class M5eControl
                         Continue For
 
                     Case TagRecord.TagStatus.Read
-                        If (WriteUniqueTag(TagRec.RFIDTag.TagDataBytes, TagRec.NewTag.FullEPC, TagDataStr)) Then
+                        If (WriteUniqueTag(TagRec.RFIDTag.TagDataBytes, TagRec.NewTag.FullEPC, ErrMsg)) Then
                             TagRec.Status = TagRecord.TagStatus.WriteSuccess
                             RaiseMassTagWriteResult(TagRec)
 
@@ -1371,7 +1365,7 @@ Public Class M5eControl
                             'The tag was read but did not have the correct data, so rewrite it
                             TagRec.Status = TagRecord.TagStatus.WriteError
 
-                            If (WriteUniqueTag(TagRec.RFIDTag.TagDataBytes, TagRec.NewTag.FullEPC, TagDataStr)) Then
+                            If (WriteUniqueTag(TagRec.RFIDTag.TagDataBytes, TagRec.NewTag.FullEPC, ErrMsg)) Then
                                 TagRec.Status = TagRecord.TagStatus.WriteSuccess
                                 RaiseMassTagWriteResult(TagRec)
 
@@ -1383,7 +1377,7 @@ Public Class M5eControl
 
                     Case TagRecord.TagStatus.WriteError
                         'Do the write all over again and hope for the best
-                        If (WriteUniqueTag(TagRec.RFIDTag.TagDataBytes, TagRec.NewTag.FullEPC, TagDataStr)) Then
+                        If (WriteUniqueTag(TagRec.RFIDTag.TagDataBytes, TagRec.NewTag.FullEPC, ErrMsg)) Then
                             TagRec.Status = TagRecord.TagStatus.WriteSuccess
                             RaiseMassTagWriteResult(TagRec)
 

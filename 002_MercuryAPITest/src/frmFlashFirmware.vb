@@ -1,4 +1,3 @@
-Imports M5eNET = RenleTro.RFID.ThingMagic
 Imports System.IO
 Imports RenleTro.FTDI
 Imports RenleTro.Logger
@@ -38,8 +37,6 @@ Public Class frmFlashFirmware
         Dim strSerialNumber As String = Nothing
         Dim iStat As FTDI.StatusCode = FTDI.StatusCode.OK
 
-        iStat = FTDI.StatusCode.OK
-        iNumAttachedDevices = 0
         If FTDIUSBPort.GetNumberAttachedDevices(iNumAttachedDevices, iStat) Then
             Console.WriteLine(My.Resources.NumberOfFTDIDevicesFound + iNumAttachedDevices.ToString())
             Console.WriteLine("")
@@ -114,7 +111,6 @@ Public Class frmFlashFirmware
         AppLogger.LogMsg(LogLevel.Debug, My.Resources.TmrDingGettingListOfFTDIDevices)
         Dim FTDIDevices As List(Of FTDI.DeviceInfo) = Nothing
         Dim foundDev As Boolean = False
-        FTDIDevices = Nothing
 
         Dim iStat As FTDI.StatusCode = FTDI.StatusCode.OK
         If FTDIUSBPort.GetDeviceList(FTDIDevices, iStat) Then
@@ -154,7 +150,7 @@ Public Class frmFlashFirmware
 
             ' The FTDI chip ID has already been obtained, specify it when starting up
             mRdrMgr.SerialNumber = serial
-            mRdrMgr.Antenna = M5eNET.Antennas.Antenna1
+            mRdrMgr.Antenna = Antennas.Antenna1
 
             mRdrMgr.Start()
         End If
@@ -225,7 +221,7 @@ Public Class frmFlashFirmware
 
             ' Kept so the flash click picks the firmware image for the same hardware type that
             ' chose minVersion here.
-            mHwVersion = CType(RdrInfo.HardwareVersion, M5eNET.HardwareVersions)
+            mHwVersion = CType(RdrInfo.HardwareVersion, HardwareVersions)
 
             Dim minVersion As New Version(9, 9, 9, 9)
 
@@ -302,14 +298,14 @@ Public Class frmFlashFirmware
 #Region "Button Click Methods"
 
     Private Sub btnFlashFirmware_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FlashButton.Click
-        Dim mstrm As MemoryStream
+        Dim FirmwareStream As MemoryStream
         Select Case mHwVersion
             Case HardwareVersions.Module, HardwareVersions.Devkit
-                mstrm = New MemoryStream(My.Resources.M5eFW_1_7_5_3)
+                FirmwareStream = New MemoryStream(My.Resources.M5eFW_1_7_5_3)
             Case HardwareVersions.Nano
-                mstrm = New MemoryStream(My.Resources.NanoFW_1_9_0_1B)
+                FirmwareStream = New MemoryStream(My.Resources.NanoFW_1_9_0_1B)
             Case HardwareVersions.Micro
-                mstrm = New MemoryStream(My.Resources.MicroFW_1_B_2_5)
+                FirmwareStream = New MemoryStream(My.Resources.MicroFW_1_B_2_5)
             ' Hardware with no bundled image returns without touching the reader.
             Case Else
                 'not supported return
@@ -324,7 +320,7 @@ Public Class frmFlashFirmware
         FlashButton.Enabled = False
 
         ' The stream is handed to FlashFirmware and not disposed here.
-        mRdrMgr.FlashFirmware(mstrm)
+        mRdrMgr.FlashFirmware(FirmwareStream)
     End Sub
 
 #End Region

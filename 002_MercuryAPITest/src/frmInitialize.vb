@@ -53,7 +53,6 @@ Partial Public Class frmInitialize
         Dim ftdiList As List(Of FTDI.DeviceInfo) = Nothing
         Dim retVal As String = Nothing
 
-        status = Nothing
         If FTDIUSBPort.GetDeviceList(ftdiList, status) Then
             If ftdiList.Count > 0 Then
                 For Each di As FTDI.DeviceInfo In ftdiList
@@ -338,18 +337,18 @@ Partial Public Class frmInitialize
 
     Private Sub btnWriteID_Click(sender As System.Object, e As System.EventArgs) Handles WriteIdButton.Click
 
-        Dim PC As Integer = 6
-        Dim PC2 As String = PcTextBox.Text.Replace("-", "")
+        Dim WordCount As Integer = 6
+        Dim PC As String = PcTextBox.Text.Replace("-", "")
 
         If Use128BitCheckBox.Checked Then
-            PC = 8
+            WordCount = 8
         End If
 
         'Set the TagId to the PC and then the value in the form
-        mCurrentData = TagIdTextBox.Text.Replace("-", "").PadRight(PC * 4, "0"c)
+        mCurrentData = TagIdTextBox.Text.Replace("-", "").PadRight(WordCount * 4, "0"c)
         ' The final string has the form "<PC>.0000.<24 or 32 hex digits>" and is handed to
         ' EPCMemory.ParseHex.
-        mCurrentData = PC2 & ".0000." & mCurrentData
+        mCurrentData = PC & ".0000." & mCurrentData
         Dim MyTag As EPCMemory = EPCMemory.ParseHex(mCurrentData)
         If mRdrMgr IsNot Nothing Then
             mRdrMgr.StartWriteTag(5000, MyTag)

@@ -1,7 +1,6 @@
 Imports RenleTro
 Imports RenleTro.RFID
 Imports RenleTro.RFID.ThingMagic
-Imports RenleTro.RFID.EPCglobal.Gen2
 Imports RenleTro.Logger
 
 Public Class frmMassTagClear
@@ -31,8 +30,6 @@ Public Class frmMassTagClear
         Dim status As FTDI.FTDI.StatusCode = 0
         Dim iSerialNum As String = Nothing
 
-        status = 0
-        numDev = 0
         Dim statusb As Boolean = FTDI.FTDIUSBPort.GetNumberAttachedDevices(numDev, status)
         If statusb = True Then
             Console.WriteLine("Number of FTDI devices detected: " & numDev.ToString)
